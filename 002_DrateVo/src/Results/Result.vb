@@ -1,0 +1,24 @@
+Namespace Results 'pub !DIR
+    ''' <summary>
+    ''' Success is fixed at construction; derived results choose it in their own constructors.
+    ''' </summary>
+    Public Class Result
+        Implements IResult
+
+        Public ReadOnly Property Success As Boolean Implements IResult.Success
+            <DebuggerStepThrough()>
+            Get
+                Return _Success 'pub prp m3t|GEN CRD interface mismatch
+            End Get
+        End Property
+        Private _Success As Boolean
+
+        <DebuggerStepThrough()>
+        Public Sub New(ByVal NewSuccess As Boolean)
+
+            _Success = NewSuccess 'cons
+
+        End Sub
+
+    End Class
+End Namespace
