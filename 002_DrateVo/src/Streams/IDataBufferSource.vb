@@ -5,6 +5,7 @@ Namespace Streams
     ''' </summary>
     ''' <typeparam name="T">Type of the data items.</typeparam>
     Public Interface IDataBufferSource(Of T)
+        Event DataReceived As EventHandler(Of BufferDataReceivedEventArgs(Of T))
         Sub Flush()
         ''' <summary>
         ''' Returns Boolean, so it decides equality of two items, not their order.

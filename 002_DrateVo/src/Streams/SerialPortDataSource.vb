@@ -7,7 +7,7 @@ Namespace Streams 'pub !DIR
     Public Class SerialPortDataSource
         Implements IDataBufferSource(Of Byte)
 
-        Public Event DataReceived As EventHandler(Of BufferDataReceivedEventArgs(Of Byte)) 'pub evt
+        Public Event DataReceived As EventHandler(Of BufferDataReceivedEventArgs(Of Byte)) Implements IDataBufferSource(Of Byte).DataReceived 'pub evt
 
         Public ReadOnly Property Port As SerialPort
             <DebuggerStepThrough()>

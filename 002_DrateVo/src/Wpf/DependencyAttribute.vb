@@ -1,0 +1,31 @@
+Namespace Wpf
+
+    ''' <summary>
+    ''' Marks a property of a <see cref="ViewModelBase"/> whose change notice follows those of the named properties.
+    ''' </summary>
+    <AttributeUsage(AttributeTargets.Property, AllowMultiple:=True, Inherited:=True)>
+    Public Class DependencyAttribute
+        Inherits Attribute
+
+        Public ReadOnly Property DependsOn As String()
+
+        Public Sub New(ParamArray DependsOn As String())
+            Me.DependsOn = DependsOn
+        End Sub
+
+    End Class
+
+    ''' <summary>
+    ''' Marks a <see cref="DelegateCommand"/> property whose CanExecuteChanged follows the named properties.
+    ''' </summary>
+    <AttributeUsage(AttributeTargets.Property, AllowMultiple:=True, Inherited:=True)>
+    Public Class CommandDependencyAttribute
+        Inherits DependencyAttribute
+
+        Public Sub New(ParamArray DependsOn As String())
+            MyBase.New(DependsOn)
+        End Sub
+
+    End Class
+
+End Namespace
