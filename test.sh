@@ -3,9 +3,10 @@
 set -eu
 cd "$(dirname "$0")"
 bash stubs/build.sh
-dotnet build 002_DrateVo/tests/DrateVo.Tests.vbproj -c Debug -nologo -v q
+dotnet build GamepadControl.sln -c Debug -nologo -v q
 runner=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 export LD_LIBRARY_PATH="$PWD/stubs/bin${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
 export MONO_IOMAP=all
 xvfb-run -a mono "$runner" \
-  002_DrateVo/tests/bin/Debug/net48/DrateVo.Tests.dll -noshadow "$@"
+  002_DrateVo/tests/bin/Debug/net48/DrateVo.Tests.dll \
+  001_GamepadControl/tests/bin/Debug/net48/GamepadControl.Tests.dll -noshadow "$@"

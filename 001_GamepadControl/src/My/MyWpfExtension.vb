@@ -47,7 +47,6 @@ Namespace My
         End Property
 
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
-        <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")> _
         Friend NotInheritable Class MyWindows
             Public m_DebugGamepadStatesWindow As Global.GamepadControl.Views.DebugGamepadStatesWindow.DebugGamepadStatesWindow
             Public Property DebugGamepadStatesWindow() As Global.GamepadControl.Views.DebugGamepadStatesWindow.DebugGamepadStatesWindow
@@ -89,18 +88,6 @@ Namespace My
                     If value Is Me.m_MainWindow Then Exit Property
                     If value IsNot Nothing Then Throw New ArgumentException("Property can only be set to Nothing")
                     Dispose__Instance__(Me.m_MainWindow)
-                End Set
-            End Property
-            Public m_MultiActionSelectorWindow As Global.GamepadControl.Views.MultiActionSelectorWindow.MultiActionSelectorWindow
-            Public Property MultiActionSelectorWindow() As Global.GamepadControl.Views.MultiActionSelectorWindow.MultiActionSelectorWindow
-                Get
-                    Me.m_MultiActionSelectorWindow = Create__Instance__(Of Global.GamepadControl.Views.MultiActionSelectorWindow.MultiActionSelectorWindow)(Me.m_MultiActionSelectorWindow)
-                    Return Me.m_MultiActionSelectorWindow
-                End Get
-                Set(value As Global.GamepadControl.Views.MultiActionSelectorWindow.MultiActionSelectorWindow)
-                    If value Is Me.m_MultiActionSelectorWindow Then Exit Property
-                    If value IsNot Nothing Then Throw New ArgumentException("Property can only be set to Nothing")
-                    Dispose__Instance__(Me.m_MultiActionSelectorWindow)
                 End Set
             End Property
             <Global.System.Diagnostics.DebuggerHidden()> _

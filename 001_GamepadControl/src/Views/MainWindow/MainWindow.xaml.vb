@@ -310,7 +310,7 @@ Partial Public Class MainWindow
 
         Dim SerializationContext As New KeyBinding.Serialization.SerializationContext
 
-        For Each Configuration In Configurations
+        For Each Configuration As KeyBindingConfiguration In Configurations
             ' Identifiers are new for every save and only link entries within one file;
             ' configurations are matched by reference, so duplicate names are allowed. They must
             ' all be registered before any action is serialized, since actions resolve other
@@ -351,7 +351,7 @@ Partial Public Class MainWindow
         ' First pass: every configuration is created and registered under its identifier before
         ' any action is read, so actions can refer to configurations that appear later in the
         ' file.
-        For Each Configuration In Data.<Configurations>.Elements()
+        For Each Configuration As XElement In Data.<Configurations>.Elements()
             Dim New_Configuration As New KeyBindingConfiguration With {.Name = Configuration.GetAttributeString("Name")}
             ToBeLoaded_Configurations.Add(Tuple.Create(
               New_Configuration,
@@ -364,7 +364,7 @@ Partial Public Class MainWindow
                 )
         Next
 
-        For Each Configuration In ToBeLoaded_Configurations
+        For Each Configuration As Tuple(Of KeyBindingConfiguration, XElement) In ToBeLoaded_Configurations
             For Each Action_Definitio In Configuration.Item2.<Actions>.Elements()
                 Dim New_Action As New KeyBinding.Configurations.BoundAction
                 New_Action.Input = Action_Definitio.GetAttributeEnum(Of GamepadInput)("Input")

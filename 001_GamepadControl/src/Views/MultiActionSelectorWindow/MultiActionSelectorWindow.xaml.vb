@@ -106,6 +106,14 @@ Public Class MultiActionSelectorWindow
 
 
 
+    Private Function DirectionFromDPad(State As GamepadControl.XInput.IGamepadState) As Direction?
+        If State.GetButtonIsDown(XInput.Button.DPadUp) Then Return Direction.Up
+        If State.GetButtonIsDown(XInput.Button.DPadDown) Then Return Direction.Down
+        If State.GetButtonIsDown(XInput.Button.DPadLeft) Then Return Direction.Left
+        If State.GetButtonIsDown(XInput.Button.DPadRight) Then Return Direction.Right
+        Return Nothing
+    End Function
+
     Private Function DirectionFromStick(StickValue As Vector2D) As Direction?
         If StickValue.Length < 0.5 Then Return Nothing
         ' Shifts the angle into 0..2π, with 0 pointing right and positive Y up: (0,1) gives π/2,

@@ -84,7 +84,7 @@ Public Class SequenceActionSubActionViewModel
     Public Sub New(NewTarget As SequenceActionSubAction)
         MyBase.New(NewTarget)
         AddExternalPropertyDependency("IsValid", Target, "Action")
-        AddExternalPropertyChangedHandler(Target, "Action", AddressOf Target_PropertyChanged)
+        AddExternalPropertyChangedHandler(Target, {"Action"}, AddressOf Target_PropertyChanged)
         ' Runs after the handlers are registered, so an action that is already set gets its editor
         ' at construction.
         UpdateSubViewModel()
