@@ -22,15 +22,36 @@ Public Module AttributeExtensions
 	''' </summary>
 	<System.Runtime.CompilerServices.Extension()> _
 	Public Function SubTypesWithAttribute(Of T As Attribute)(ByVal Target As Type) As List(Of TypeWithAttributes(Of T))
-		' Only types in Target's own assembly are scanned, and Target itself is left out. GetTypes
-		' throws ReflectionTypeLoadException if any type there fails to load.
+		' Only types in Target's own assembly are scanned, and Target itself is left out. Types
+		' that cannot be loaded or inspected here are passed over.
 		Return _
-		 (From Type In Target.Assembly.GetTypes _
+		 (From Type In Target.Assembly.GetInspectableTypes _
 		  Where (Type <> Target) AndAlso Target.IsAssignableFrom(Type) _
 		  Let Attributes = Type.GetCustomAttributes(GetType(T), False) _
 		  Where Attributes.Length > 0 _
 		  Select New TypeWithAttributes(Of T) _
 		   (Type, Attributes.AsTypedEnumerable(Of T).ToList)).ToList
+	End Function
+
+	''' <summary>
+	''' The types of <paramref name="Assembly"/> that load and whose layout and attributes can be read. A type
+	''' that cannot, e.g. one built on an assembly this platform lacks, is passed over.
+	''' </summary>
+	<System.Runtime.CompilerServices.Extension()> _
+	Public Function GetInspectableTypes(ByVal Assembly As System.Reflection.Assembly) As IEnumerable(Of Type)
+		Dim Types As Type()
+		Try
+			Types = Assembly.GetTypes
+		Catch ex As System.Reflection.ReflectionTypeLoadException
+			Types = ex.Types
+		End Try
+		Return Types.Where(Function(Type)
+			                   Try
+				                   Return Type IsNot Nothing AndAlso GetType(Object).IsAssignableFrom(Type) AndAlso Type.GetCustomAttributes(False) IsNot Nothing
+			                   Catch ex As TypeLoadException
+				                   Return False
+			                   End Try
+		                   End Function)
 	End Function
 
 	''' <summary>

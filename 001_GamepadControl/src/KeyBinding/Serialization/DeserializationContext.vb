@@ -40,7 +40,7 @@ Public Class DeserializationContext
     ''' without one, Constructor stays Nothing.
     ''' </summary>
     Shared Sub New()
-        For Each Type As Type In GetType(KeyBindingAction).Assembly.GetTypes
+        For Each Type As Type In DrateVo.Extensions.AttributeExtensions.GetInspectableTypes(GetType(KeyBindingAction).Assembly)
             Dim Attributes = Type.GetCustomAttributes(GetType(SerializableThingAttribute), False)
             If Attributes.Length > 0 Then
                 ThingClasses.Add(New DeserializableThing With {.Type = Type, .TagName = CType(Attributes(0), SerializableThingAttribute).TagName, .Constructor = Type.GetConstructor(New Type() {GetType(DeserializationContext), GetType(XElement)})})

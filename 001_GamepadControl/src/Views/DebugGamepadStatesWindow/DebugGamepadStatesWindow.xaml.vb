@@ -94,19 +94,51 @@ Namespace Views.DebugGamepadStatesWindow
 
 		Public Property Player1LeftMotorVibration As Single = 0
 		Public Property Player1RightMotorVibration As Single = 0
-		Public Property Player1Data As String = ""
+		Public Property Player1Data As String
+			Get
+				Return _Player1Data
+			End Get
+			Set(value As String)
+				ExtendedChangeIfDifferent(_Player1Data, value, "Player1Data")
+			End Set
+		End Property
+		Private _Player1Data As String = ""
 
 		Public Property Player2LeftMotorVibration As Single = 0
 		Public Property Player2RightMotorVibration As Single = 0
-		Public Property Player2Data As String = ""
+		Public Property Player2Data As String
+			Get
+				Return _Player2Data
+			End Get
+			Set(value As String)
+				ExtendedChangeIfDifferent(_Player2Data, value, "Player2Data")
+			End Set
+		End Property
+		Private _Player2Data As String = ""
 
 		Public Property Player3LeftMotorVibration As Single = 0
 		Public Property Player3RightMotorVibration As Single = 0
-		Public Property Player3Data As String = ""
+		Public Property Player3Data As String
+			Get
+				Return _Player3Data
+			End Get
+			Set(value As String)
+				ExtendedChangeIfDifferent(_Player3Data, value, "Player3Data")
+			End Set
+		End Property
+		Private _Player3Data As String = ""
 
 		Public Property Player4LeftMotorVibration As Single = 0
 		Public Property Player4RightMotorVibration As Single = 0
-		Public Property Player4Data As String = ""
+		Public Property Player4Data As String
+			Get
+				Return _Player4Data
+			End Get
+			Set(value As String)
+				ExtendedChangeIfDifferent(_Player4Data, value, "Player4Data")
+			End Set
+		End Property
+		Private _Player4Data As String = ""
 
 		Public Sub New()
 			MyBase.New(True)

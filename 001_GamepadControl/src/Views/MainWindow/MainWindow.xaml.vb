@@ -102,6 +102,15 @@ Partial Public Class MainWindow
         ' The deletion is saved straight away, so it is permanent once confirmed.
         If MessageBox.Show("Soll diese Konfiguration wirklich gelöscht werden? Dies kann nicht rückgängig gemacht werden!", "Wirklich löschen?", MessageBoxButton.YesNo, MessageBoxImage.Warning) = MessageBoxResult.Yes Then
             Configurations.Remove(Configuration.Target)
+            ' Nothing may point at the removed configuration any more, or saving cannot name it.
+            For Each Gamepad In Gamepads
+                If Gamepad.Configuration Is Configuration.Target Then Gamepad.Configuration = Nothing
+            Next
+            For Each OtherConfiguration In Configurations
+                For Each Entry In OtherConfiguration.Actions
+                    Entry.Action.ReplaceReferencedConfiguration(Configuration.Target, Nothing)
+                Next
+            Next
             SaveSettings()
         End If
     End Sub

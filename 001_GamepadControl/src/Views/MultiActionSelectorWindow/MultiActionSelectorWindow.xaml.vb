@@ -79,8 +79,10 @@ Public Class MultiActionSelectorWindow
     ''' </summary>
     Private Sub SelectInDirection(ByVal Direction As Direction)
         If ViewModel.CurrentSelectionIndex = -1 Then
-            ViewModel.CurrentSelectionDirection = Direction
-            ViewModel.CurrentSelectionIndex = 0
+            If IsValidIndexForThisDirection(Direction, 0) Then
+                ViewModel.CurrentSelectionDirection = Direction
+                ViewModel.CurrentSelectionIndex = 0
+            End If
         Else
             If ViewModel.CurrentSelectionDirection = Direction Then
                 If IsValidIndexForThisDirection(Direction, ViewModel.CurrentSelectionIndex + 1) Then ViewModel.CurrentSelectionIndex += 1

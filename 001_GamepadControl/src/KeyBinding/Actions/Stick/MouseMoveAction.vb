@@ -33,6 +33,9 @@ Public Class MouseMoveAction
     Public Sub New()
 
     End Sub
+    Public Sub New(Context As Serialization.DeserializationContext, Source As XElement)
+        MyBase.New(Context, Source.Element("Base").Element("StickKeyBindingActionBase"))
+    End Sub
 
 
     ''' <summary>

@@ -30,6 +30,13 @@ Public Class MouseWheelAction
         Return New MouseWheelAction()
     End Function
 
+    Public Sub New()
+
+    End Sub
+    Public Sub New(Context As Serialization.DeserializationContext, Source As XElement)
+        MyBase.New(Context, Source.Element("Base").Element("StickKeyBindingActionBase"))
+    End Sub
+
 
     ''' <summary>
     ''' The base state is nested under Base, just as in MouseMoveAction.

@@ -14,7 +14,7 @@ Public MustInherit Class StickKeyBindingActionBase
     ''' <summary>
     ''' Per-axis multiplier, applied last in GetMovementValue.
     ''' </summary>
-    Protected MovementFactor As Vector2D
+    Protected MovementFactor As New Vector2D(1, 1)
 
     Public Property SlopeMode As SlopeMode
         Get
@@ -54,6 +54,20 @@ Public MustInherit Class StickKeyBindingActionBase
     Private _InvertY As Boolean
 
 
+    Protected Sub New()
+
+    End Sub
+    ''' <summary>
+    ''' Reads back the StickKeyBindingActionBase element that Serialize writes.
+    ''' </summary>
+    Protected Sub New(Context As Serialization.DeserializationContext, Source As XElement)
+        SlopeMode = Source.GetAttributeEnum(Of SlopeMode)("SlopeMode")
+        Speed = Source.GetAttributeDouble("Speed")
+        InvertX = Source.GetAttributeBoolean("InvertX")
+        InvertY = Source.GetAttributeBoolean("InvertY")
+    End Sub
+
+
     <MultithreadingAwareness()>
     Protected MustOverride Sub ApplyActionCore(MovementX As Integer, MovementY As Integer)
     Protected MustOverride Function CloneStickKeyBindingActionBase() As StickKeyBindingActionBase
@@ -75,7 +89,7 @@ Public MustInherit Class StickKeyBindingActionBase
     ''' remainders.
     ''' </summary>
     <MultithreadingAwareness()>
-    Private MovementValues As Dictionary(Of GamepadData.Gamepad, MovementData)
+    Private MovementValues As New Dictionary(Of GamepadData.Gamepad, MovementData)
 
 
     ''' <summary>

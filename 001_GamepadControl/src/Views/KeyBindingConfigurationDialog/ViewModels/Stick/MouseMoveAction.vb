@@ -14,6 +14,7 @@ Public Class MouseMoveAction
     Private _SpeedTextIsValid As Boolean = True
     Private _CastedTarget As GamepadControl.KeyBinding.Actions.Stick.MouseMoveAction
 
+    <Dependency("SpeedTextIsValid")>
     Public Overrides ReadOnly Property IsValid As Boolean
         Get
             Return SpeedTextIsValid

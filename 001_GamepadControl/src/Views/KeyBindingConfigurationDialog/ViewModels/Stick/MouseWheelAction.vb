@@ -14,6 +14,7 @@ Public Class MouseWheelAction
     Private _SpeedTextIsValid As Boolean = True
     Private _CastedTarget As GamepadControl.KeyBinding.Actions.Stick.MouseWheelAction
 
+    <Dependency("SpeedTextIsValid")>
     Public Overrides ReadOnly Property IsValid As Boolean
         Get
             Return SpeedTextIsValid
