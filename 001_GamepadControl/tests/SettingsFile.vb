@@ -10,7 +10,8 @@ Module SettingsFile
     Public Function Save(Configurations As IEnumerable(Of KeyBindingConfiguration)) As XElement
         Dim Context As New SerializationContext
         For Each Configuration As KeyBindingConfiguration In Configurations
-            Context.ReferencableConfigurations.Add(Configuration, Guid.NewGuid())
+            ' SaveSettings takes new identifiers; numbered ones let two saves be compared.
+            Context.ReferencableConfigurations.Add(Configuration, New Guid(Context.ReferencableConfigurations.Count + 1, 0, 0, New Byte(7) {}))
         Next
         Return <Settings>
                    <Configurations>
