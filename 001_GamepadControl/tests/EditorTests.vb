@@ -93,8 +93,12 @@ Public Class EditorTests
         Assert.True(Steps.Item1.IsValid)
 
         Dim Key = Editor(Of Editors.KeyboardKeyAction)(GetType(KeyboardKeyAction))
-        Key.Item2.CastedTarget.Mode = KeyboardMode.Character
         Key.Item2.CharacterText = "ab"
+        Assert.True(Key.Item1.IsValid)
+        Dim Notices As New List(Of String)
+        AddHandler Key.Item1.PropertyChanged, Sub(s, e) Notices.Add(e.PropertyName)
+        Key.Item2.CastedTarget.Mode = KeyboardMode.Character
+        Assert.Contains("IsValid", Notices)
         Assert.False(Key.Item1.IsValid)
         Key.Item2.CharacterText = "x"
         Assert.True(Key.Item1.IsValid)

@@ -60,7 +60,15 @@ Namespace Views.KeyBindingConfigurationDialog
 		Inherits ViewModelBase
 
 		Public Property ExistingConfigurations As IEnumerable(Of KeyBindingConfiguration) = Nothing
-		Public Property EditedConfiguration As KeyBindingConfigurationViewModel = Nothing
+		Public Property EditedConfiguration As KeyBindingConfigurationViewModel
+			Get
+				Return Me._EditedConfiguration
+			End Get
+			Set(value As KeyBindingConfigurationViewModel)
+				Me.ExtendedChangeIfDifferent(Me._EditedConfiguration, value, "EditedConfiguration")
+			End Set
+		End Property
+		Private _EditedConfiguration As KeyBindingConfigurationViewModel = Nothing
 		Public Property Actions As ViewModelCollection(Of BoundAction, BoundActionViewModel)
 			Get
 				Return Me._Actions

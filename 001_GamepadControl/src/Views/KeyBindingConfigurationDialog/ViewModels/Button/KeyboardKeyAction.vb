@@ -66,10 +66,11 @@ Public Class KeyboardKeyAction
         MyBase.New(NewTarget)
         _CastedTarget = NewTarget
 
-        ' Both visibility flags follow the action's Mode, so they are tied to it to refresh when
-        ' the mode changes.
+        ' Both visibility flags and the text's validity follow the action's Mode, so they are tied
+        ' to it to refresh when the mode changes.
         Me.AddExternalPropertyDependency("VirtualKeyInputIsVisible", CastedTarget, New String() {"Mode"})
         Me.AddExternalPropertyDependency("CharacterInputIsVisible", CastedTarget, New String() {"Mode"})
+        Me.AddExternalPropertyDependency("CharacterTextIsValid", CastedTarget, New String() {"Mode"})
 
         ' Sets the field directly so the setter neither writes back to the action nor raises
         ' change notifications during construction.
