@@ -300,12 +300,12 @@ Namespace Wpf
             For Each DependName In DependsOn
                 ' Check externalproperty
                 GetPropertyInfo(Source, DependName, ViewModelPropertyName)
+                ' Add PropertyChanged event, once per source, so each change is passed on once
+                If Not ExternalDependencies.ContainsKey(Source) Then AddHandler Source.PropertyChanged, AddressOf ExternalPropertyChanged
                 ' Add or get source store
                 Dim VM_ExternalDependencies = ExternalDependencies.GetOrNew(Source)
                 ' Add or get list of dependencies of the same source
                 Dim ModelDependencies = VM_ExternalDependencies.GetOrNew(DependName)
-                ' Add PropertyChanged event
-                AddHandler Source.PropertyChanged, AddressOf ExternalPropertyChanged
                 ' Add dependency
                 ModelDependencies.Add(New PropertyDependency(ViewModelPropertyName, False, True, Source, VMP))
             Next
