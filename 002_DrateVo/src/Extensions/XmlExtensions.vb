@@ -211,9 +211,8 @@ Namespace Extensions
         <System.Runtime.CompilerServices.Extension()>
         <System.Diagnostics.DebuggerStepThrough>
         Public Function GetAttributeDouble(ByVal Target As XElement, ByVal AttributeName As String) As Double
-            ' Parses with the current culture and allows group separators, so under a culture
-            ' whose group separator is a dot, 1.5 reads as 15.
-            Return Double.Parse(Target.GetAttributeString(AttributeName))
+            ' Parses invariant text, as XAttribute writes it, whatever the current culture.
+            Return Double.Parse(Target.GetAttributeString(AttributeName), Globalization.CultureInfo.InvariantCulture)
         End Function
 
         ''' <summary>
@@ -230,8 +229,8 @@ Namespace Extensions
             Dim value As String = Target.TryGetAttributeString(AttributeName)
             If value Is Nothing Then Return Nothing
             Dim result As Double
-            ' The same culture rule applies as in GetAttributeDouble.
-            If Double.TryParse(value, result) Then Return result
+            ' The same invariant rule applies as in GetAttributeDouble.
+            If Double.TryParse(value, Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, Globalization.CultureInfo.InvariantCulture, result) Then Return result
             If ThrowOnFormatError Then Throw New FormatException($"Der Wert '{value}' kann nicht zu Double geparst werden.")
             Return Nothing
         End Function
