@@ -166,7 +166,9 @@ Namespace Extensions
                 ' included.
                 Result = Result Or (CLng(Bytes(i) And &HFFUL) << (If(LittleEndian, i, Count - 1 - i) * 8))
             Next
-            Return Result
+            ' Shifting the top byte up to bit 63 and arithmetically back spreads its sign bit, so
+            ' FE FF as Int16 gives -2. With Count 8 the shift is 0.
+            Return (Result << (64 - Count * 8)) >> (64 - Count * 8)
         End Function
 
         ''' <summary>

@@ -46,8 +46,11 @@ Namespace Streams 'pub !DIR<!MOD>
                 ' Reset must be called before matching continues.
                 Return Not DataEnumerator.MoveNext
             Else
+                ' After a partial match the mismatching item may itself begin the delimiter, as the
+                ' second 13 in 13 13 10, so it is tested again from the start.
+                Dim WasMatching As Boolean = CurrentIndex > 0
                 Reset()
-                Return False
+                Return WasMatching AndAlso TryMatchNext(Value)
             End If
         End Function
         <DebuggerStepThrough()>
