@@ -86,7 +86,8 @@ Namespace Extensions
                 PossibilitiesCount = PossibilitiesB.Count
             Next
 
-            Return Results
+            ' With a single item no round runs, and its one-item list is the only ordering.
+            Return PossibilitiesB
         End Function
 
         ''' <summary>
