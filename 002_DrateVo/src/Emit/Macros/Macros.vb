@@ -112,7 +112,7 @@ Public Module Macros
 		    "DelegateType")
 
 		Dim EventFieldAttributes As FieldAttributes = FieldAttributes.Private
-		' VtableLayoutMask has the same value as NewSlot. The accessors are virtual, final and
+		' VtableLayoutMask has the same value as NewSlot. Instance accessors are virtual, final and
 		' new-slot, so they can implement an interface event but cannot be overridden.
 		Dim EventMethodAttributes As MethodAttributes = MethodAttributes.SpecialName Or MethodAttributes.VtableLayoutMask Or _
 		                                                MethodAttributes.Final Or MethodAttributes.HideBySig Or MethodAttributes.Virtual
@@ -139,7 +139,8 @@ Public Module Macros
 		Dim HasThis As CallingConventions
 		If (IsStatic) Then
 			EventFieldAttributes = EventFieldAttributes Or FieldAttributes.Static
-			EventMethodAttributes = EventMethodAttributes Or MethodAttributes.Static
+			' A static method cannot be virtual, so the vtable flags are dropped for static accessors.
+			EventMethodAttributes = (EventMethodAttributes Or MethodAttributes.Static) And Not (MethodAttributes.VtableLayoutMask Or MethodAttributes.Final Or MethodAttributes.Virtual)
 			HasThis = CallingConventions.Standard
 		Else
 			HasThis = CallingConventions.HasThis
