@@ -211,7 +211,7 @@ Namespace Extensions
         <System.Runtime.CompilerServices.Extension()>
         <System.Diagnostics.DebuggerStepThrough>
         Public Function GetAttributeDouble(ByVal Target As XElement, ByVal AttributeName As String) As Double
-            ' Parses invariant text, as XAttribute writes it.
+            ' Parses invariant text, as XAttribute writes it, whatever the current culture.
             Return Double.Parse(Target.GetAttributeString(AttributeName), Globalization.CultureInfo.InvariantCulture)
         End Function
 
@@ -229,7 +229,7 @@ Namespace Extensions
             Dim value As String = Target.TryGetAttributeString(AttributeName)
             If value Is Nothing Then Return Nothing
             Dim result As Double
-            ' The same culture rule applies as in GetAttributeDouble.
+            ' The same invariant rule applies as in GetAttributeDouble.
             If Double.TryParse(value, Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, Globalization.CultureInfo.InvariantCulture, result) Then Return result
             If ThrowOnFormatError Then Throw New FormatException($"Der Wert '{value}' kann nicht zu Double geparst werden.")
             Return Nothing
