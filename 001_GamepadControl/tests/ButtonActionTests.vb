@@ -3,9 +3,7 @@ Imports System.Windows.Forms
 Imports GamepadControl.GamepadData
 Imports GamepadControl.KeyBinding.Actions
 Imports GamepadControl.KeyBinding.Actions.Button
-Imports GamepadControl.KeyBinding.Configurations
 Imports GamepadControl.Native.SendInput
-Imports GamepadControl.Views.KeyBindingConfigurationDialog
 
 Public Class ButtonActionTests
 
@@ -19,10 +17,10 @@ Public Class ButtonActionTests
         Dim Pad As New Gamepad(PlayerNumber.One)
         Dim Log = SendInputLog.Capture(Sub()
                                            Tap(New KeyboardKeyAction With {.VirtualKey = VirtualKey.F1, .Character = "x"c}, Pad)
-                                           Tap(New KeyboardKeyAction With {.Mode = KeyboardMode.Character, .VirtualKey = VirtualKey.F1, .Character = "ß"c}, Pad)
+                                           Tap(New KeyboardKeyAction With {.Mode = KeyboardMode.Character, .VirtualKey = VirtualKey.F1, .Character = "한"c}, Pad)
                                        End Sub)
         Assert.Equal({"keyboard vk=112 scan=0 flags=0", "keyboard vk=112 scan=0 flags=2",
-                      "keyboard vk=0 scan=223 flags=4", "keyboard vk=0 scan=223 flags=6"}, Log)
+                      "keyboard vk=0 scan=54620 flags=4", "keyboard vk=0 scan=54620 flags=6"}, Log)
     End Sub
 
     <Fact>
@@ -85,18 +83,6 @@ Public Class ButtonActionTests
         Finally
             IO.Directory.Delete(Folder, True)
         End Try
-    End Sub
-
-    <Fact>
-    Public Sub ANonExistingProgramIsValidOnlyWhenIgnored()
-        Dim Action As New RunProgramAction With {.FilePath = "/nonexisting/program"}
-        Dim ViewModel As New BoundActionViewModel(New BoundAction With {.Input = GamepadInput.Start, .Action = Action})
-        Assert.False(ViewModel.IsValid)
-        Action.IgnoreNonExistingFilePath = True
-        Assert.True(ViewModel.IsValid)
-        Action.IgnoreNonExistingFilePath = False
-        Action.FilePath = "/bin/sh"
-        Assert.True(ViewModel.IsValid)
     End Sub
 
     <Theory>

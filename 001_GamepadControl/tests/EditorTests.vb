@@ -109,6 +109,9 @@ Public Class EditorTests
         Assert.False(Program.Item1.IsValid)
         Program.Item2.CastedTarget.IgnoreNonExistingFilePath = True
         Assert.True(Program.Item1.IsValid)
+        Program.Item2.CastedTarget.IgnoreNonExistingFilePath = False
+        Program.Item2.CastedTarget.FilePath = "/bin/sh"
+        Assert.True(Program.Item1.IsValid)
 
         Dim Change = Editor(Of Editors.ChangeConfigurationAction)(GetType(ChangeConfigurationAction))
         Assert.False(Change.Item1.IsValid)

@@ -52,8 +52,8 @@ Public Class KeyboardKeyAction
         If Mode = KeyboardMode.VirtualKey Then _KeyboardInput.VirtualKey = VirtualKey
         If Mode = KeyboardMode.Character Then
             _KeyboardInput.Flags = _KeyboardInput.Flags Or KeyEventFlags.Unicode
-            ' Convert.ToInt16 throws OverflowException for characters above U+7FFF.
-            _KeyboardInput.Scan = Convert.ToInt16(Character)
+            ' The code unit's 16 bits as they are, so characters above U+7FFF fit too.
+            _KeyboardInput.Scan = BitConverter.ToInt16(BitConverter.GetBytes(Character), 0)
         End If
         If Not IsButtonDown Then
             _KeyboardInput.Flags = _KeyboardInput.Flags Or KeyEventFlags.KeyUp
