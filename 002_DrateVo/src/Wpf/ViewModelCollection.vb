@@ -82,12 +82,9 @@ Namespace Wpf
             For Index = 0 To List.Count - 1
                 Dim Item = List(Index)
                 Dim OldIndex = SourceItems.IndexOf(Item, Index)
-                If OldIndex = Index Then
-                ElseIf OldIndex > Index Then
-                    SourceItems.RemoveAt(OldIndex)
-                    SourceItems.Insert(Index, Item)
-                    Items.Move(OldIndex, Index)
-                Else
+                If OldIndex > Index Then
+                    Move(OldIndex, Index)
+                ElseIf OldIndex = -1 Then
                     Insert(Index, Item)
                 End If
             Next
@@ -111,10 +108,7 @@ Namespace Wpf
                     RemoveAt(e.NewStartingIndex)
                     Insert(e.NewStartingIndex, DirectCast(e.NewItems(0), TItem))
                 Case NotifyCollectionChangedAction.Move
-                    Dim Item = SourceItems(e.OldStartingIndex)
-                    SourceItems.RemoveAt(e.OldStartingIndex)
-                    SourceItems.Insert(e.NewStartingIndex, Item)
-                    Items.Move(e.OldStartingIndex, e.NewStartingIndex)
+                    Move(e.OldStartingIndex, e.NewStartingIndex)
                 Case NotifyCollectionChangedAction.Reset
                     SynchronizeWithList(DirectCast(sender, IList(Of TItem)))
                     Return
@@ -127,6 +121,13 @@ Namespace Wpf
             RaiseEvent ItemCreating(Me, e)
             SourceItems.Insert(Index, Item)
             Items.Insert(Index, e.ViewModel)
+        End Sub
+
+        Private Sub Move(OldIndex As Integer, NewIndex As Integer)
+            Dim Item = SourceItems(OldIndex)
+            SourceItems.RemoveAt(OldIndex)
+            SourceItems.Insert(NewIndex, Item)
+            Items.Move(OldIndex, NewIndex)
         End Sub
 
         Private Sub RemoveAt(Index As Integer)
