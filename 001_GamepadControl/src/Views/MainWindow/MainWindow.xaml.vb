@@ -106,11 +106,7 @@ Partial Public Class MainWindow
             For Each Gamepad In Gamepads
                 If Gamepad.Configuration Is Configuration.Target Then Gamepad.Configuration = Nothing
             Next
-            For Each OtherConfiguration In Configurations
-                For Each Entry In OtherConfiguration.Actions
-                    Entry.Action.ReplaceReferencedConfiguration(Configuration.Target, Nothing)
-                Next
-            Next
+            ReplaceReferencedConfiguration(Configuration.Target, Nothing)
             SaveSettings()
         End If
     End Sub
@@ -158,16 +154,22 @@ Partial Public Class MainWindow
             Configurations(Configurations.IndexOf(Configuration.Target)) = Edited
 
             ' Über die gesamte Liste iterieren und bei Bedarf ersetzen. 
-            For Each OtherConfiguration In Configurations
-                ' This runs after the swap, so the edited configuration is scanned too and its
-                ' references to the original are redirected to itself.
-                For Each Entry In OtherConfiguration.Actions
-                    Entry.Action.ReplaceReferencedConfiguration(Original, Edited)
-                Next
-            Next
+            ' This runs after the swap, so the edited configuration is scanned too and its
+            ' references to the original are redirected to itself.
+            ReplaceReferencedConfiguration(Original, Edited)
 
             SaveSettings()
         End If
+    End Sub
+    ''' <summary>
+    ''' Points every action of every listed configuration that refers to ToReplace at ReplaceWith.
+    ''' </summary>
+    Private Sub ReplaceReferencedConfiguration(ToReplace As KeyBindingConfiguration, ReplaceWith As KeyBindingConfiguration)
+        For Each OtherConfiguration In Configurations
+            For Each Entry In OtherConfiguration.Actions
+                Entry.Action.ReplaceReferencedConfiguration(ToReplace, ReplaceWith)
+            Next
+        Next
     End Sub
 
 #Region "UI-Events"
