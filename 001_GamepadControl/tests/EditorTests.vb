@@ -134,6 +134,27 @@ Public Class EditorTests
         Assert.True(Sequence.Item1.IsValid)
     End Sub
 
+    <Fact>
+    Public Sub StepEditorsAnnounceTheValidityOfTheirChangedSteps()
+        Dim Multi = Editor(Of Editors.MultiAction)(GetType(MultiAction))
+        Dim Sequence = Editor(Of Editors.SequenceAction)(GetType(SequenceAction))
+        Dim Announced As New Dictionary(Of Object, Boolean)
+        For Each StepEditor As ViewModels.KeyBindingConfigurationDialogSubViewModel In {Multi.Item2, Sequence.Item2}
+            ' The value a binding reads when IsValid is announced, as the dialog's OK button does.
+            AddHandler StepEditor.PropertyChanged, Sub(s, e) If e.PropertyName = "IsValid" Then Announced(StepEditor) = StepEditor.IsValid
+        Next
+
+        Multi.Item2.AddNewDownActionCommand.Execute(Nothing)
+        Multi.Item2.DownActions.ViewModels.Single.SelectedActionType = GetType(MouseButtonAction)
+        Multi.Item2.AddNewLeftActionCommand.Execute(Nothing)
+        Assert.False(Announced(Multi.Item2))
+        Multi.Item2.LeftActions.ViewModels.Single.RemoveCommand.Execute(Nothing)
+        Assert.True(Announced(Multi.Item2))
+
+        Sequence.Item2.AddNewUpActionCommand.Execute(Nothing)
+        Assert.False(Announced(Sequence.Item2))
+    End Sub
+
     ''' <summary>
     ''' A button binding whose action of the given type was chosen in the dialog, with its editor.
     ''' </summary>

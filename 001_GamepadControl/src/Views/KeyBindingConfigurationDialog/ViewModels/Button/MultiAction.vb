@@ -23,8 +23,9 @@ Namespace Views.KeyBindingConfigurationDialog.ViewModels.Button
             Me.CastedTarget = NewTarget
 
             ' IsValid also depends on how many sub-actions exist, not only on whether each one is
-            ' valid. These dependencies raise IsValid again whenever any of the four target lists
-            ' grows or shrinks, including when one becomes empty.
+            ' valid. These dependencies raise IsValid whenever any of the four target lists grows
+            ' or shrinks, including when one becomes empty; Actions_ItemsChanged raises it again
+            ' once the sub-action view models follow.
             Me.AddExternalPropertyDependency("IsValid", Me.CastedTarget.UpActions, "Count")
             Me.AddExternalPropertyDependency("IsValid", Me.CastedTarget.DownActions, "Count")
             Me.AddExternalPropertyDependency("IsValid", Me.CastedTarget.LeftActions, "Count")
@@ -56,6 +57,14 @@ Namespace Views.KeyBindingConfigurationDialog.ViewModels.Button
                 Case "IsValid"
                     Me.OnPropertyChanged("IsValid")
             End Select
+        End Sub
+
+        ''' <summary>
+        ''' A list's Count notice comes before its sub-action view model is created or disposed, so
+        ''' IsValid is announced again once the view models follow the list.
+        ''' </summary>
+        Private Sub Actions_ItemsChanged(sender As Object, e As EventArgs) Handles _UpActions.ItemsChanged, _DownActions.ItemsChanged, _LeftActions.ItemsChanged, _RightActions.ItemsChanged
+            Me.OnPropertyChanged("IsValid")
         End Sub
 
         Public Overrides ReadOnly Property IsValid As Boolean

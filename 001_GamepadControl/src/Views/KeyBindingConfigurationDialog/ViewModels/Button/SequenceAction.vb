@@ -69,6 +69,14 @@ Namespace Views.KeyBindingConfigurationDialog.ViewModels.Button
             RemoveHandler e.ViewModel.MoveDown, AddressOf Action_MoveDown
         End Sub
 
+        ''' <summary>
+        ''' The step count's notice comes before the step's view model is created or disposed, so
+        ''' IsValid is announced again once the view models follow the list.
+        ''' </summary>
+        Private Sub Actions_ItemsChanged(ByVal sender As Object, ByVal e As EventArgs) Handles _Actions.ItemsChanged
+            Me.OnPropertyChanged("IsValid")
+        End Sub
+
         Private Sub Action_Remove(ByVal Sender As SequenceActionSubActionViewModel)
             ' Only the model list is changed. The matching view model goes away through the
             ' mirrored collection.
@@ -104,7 +112,8 @@ Namespace Views.KeyBindingConfigurationDialog.ViewModels.Button
             Me._CastedTarget = NewTarget
 
             ' A change in the step count re-raises IsValid. Adding the first step or removing the
-            ' last one therefore updates validity.
+            ' last one therefore updates validity; Actions_ItemsChanged raises it again once the
+            ' step view models follow.
             Me.AddExternalPropertyDependency("IsValid", Me._CastedTarget.Actions, "Count")
 
             ' Creating ViewModels for the collection
