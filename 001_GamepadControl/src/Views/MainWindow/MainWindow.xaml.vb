@@ -143,15 +143,17 @@ Partial Public Class MainWindow
             Dim Edited As KeyBindingConfiguration = Dialog.EditedConfiguration
 
             ' Wenn irgendein in Benutzung befindliches Gamepad (auch ein nicht aktives!) die zu bearbeitende Konfiguration ausgewählt hat, muss das neue Element entsprechend referenziert werden.
-            For Each Gamepad In Gamepads
-                ' Gamepads are repointed before the list entry is swapped, so no gamepad keeps
-                ' running the discarded original; inactive gamepads are included, so they resume
-                ' with the edited version.
-                If Gamepad.Configuration Is Original Then Gamepad.Configuration = Edited
-            Next
+            ' They are taken before the list entry is swapped, since the swap makes each pad's
+            ' configuration ComboBox write Nothing back, and repointed after it, once the ComboBox
+            ' can select the edited version; inactive gamepads are included, so they resume with it.
+            Dim GamepadsUsingOriginal = Gamepads.Where(Function(Gamepad) Gamepad.Configuration Is Original).ToList()
 
             ' Die alte Konfiguration muss aus der Liste entfernt werden - durch ein Duplikat ersetzen.
             Configurations(Configurations.IndexOf(Configuration.Target)) = Edited
+
+            For Each Gamepad In GamepadsUsingOriginal
+                Gamepad.Configuration = Edited
+            Next
 
             ' Über die gesamte Liste iterieren und bei Bedarf ersetzen. 
             ' This runs after the swap, so the edited configuration is scanned too and its
