@@ -6,7 +6,6 @@ bash stubs/build.sh
 dotnet build GamepadControl.sln -c Debug -nologo -v q
 runner=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 export LD_LIBRARY_PATH="$PWD/stubs/bin${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
-export MONO_IOMAP=all
 log=$(mktemp)
 set +e
 xvfb-run -a mono "$runner" \

@@ -57,7 +57,7 @@ Public Class DelegateEnumerator(Of T)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If DisposeAction IsNot Nothing Then DisposeAction()
+        DisposeAction()
     End Sub
 
 End Class

@@ -8,13 +8,10 @@ Public Class WeakReference(Of T As Class)
         MyBase.New(NewTarget)
     End Sub
 
-    Public Shadows Property Target As T
+    Public Shadows ReadOnly Property Target As T
         Get
             Return DirectCast(MyBase.Target, T)
         End Get
-        Set(value As T)
-            MyBase.Target = value
-        End Set
     End Property
 
 End Class

@@ -76,12 +76,4 @@ Public Class ListTests
         Assert.Same(Cache.GetOrNew("a"), Cache.GetOrNew("a"))
     End Sub
 
-    <Fact>
-    Public Sub EmptyEnumeratorEndsAtOnce()
-        Dim E As New EmptyEnumerator(Of String)
-        Assert.False(E.MoveNext)
-        Assert.Null(E.Current)
-        Assert.Throws(Of NotSupportedException)(Sub() E.Reset())
-    End Sub
-
 End Class

@@ -14,15 +14,12 @@ End Enum
 Public Enum Type As Integer
     Mouse = 0
     Keyboard = 1
-    Hardware = 2
 End Enum
 
 <Flags>
 Public Enum KeyEventFlags As UInteger
-    ExtendedKey = &H1
     KeyUp = &H2
     Unicode = &H4
-    ScanCode = &H8
 End Enum
 
 <Flags>
