@@ -7,7 +7,10 @@ Namespace CommonData
         Public X, Y, Width, Height As Integer
 
         Public Sub New(NewX As Integer, NewY As Integer, NewWidth As Integer, NewHeight As Integer)
-            X = NewX : Y = NewY : Width = NewWidth : Height = NewHeight
+            X = NewX
+            Y = NewY
+            Width = NewWidth
+            Height = NewHeight
         End Sub
     End Structure
 
@@ -18,7 +21,10 @@ Namespace CommonData
         Public X, Y, Width, Height As Single
 
         Public Sub New(NewX As Single, NewY As Single, NewWidth As Single, NewHeight As Single)
-            X = NewX : Y = NewY : Width = NewWidth : Height = NewHeight
+            X = NewX
+            Y = NewY
+            Width = NewWidth
+            Height = NewHeight
         End Sub
     End Structure
 
@@ -29,7 +35,10 @@ Namespace CommonData
         Public X, Y, Width, Height As Double
 
         Public Sub New(NewX As Double, NewY As Double, NewWidth As Double, NewHeight As Double)
-            X = NewX : Y = NewY : Width = NewWidth : Height = NewHeight
+            X = NewX
+            Y = NewY
+            Width = NewWidth
+            Height = NewHeight
         End Sub
     End Structure
 

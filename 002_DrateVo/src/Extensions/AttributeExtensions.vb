@@ -46,12 +46,12 @@ Public Module AttributeExtensions
 			Types = ex.Types
 		End Try
 		Return Types.Where(Function(Type)
-			                   Try
-				                   Return Type IsNot Nothing AndAlso GetType(Object).IsAssignableFrom(Type) AndAlso Type.GetCustomAttributes(False) IsNot Nothing
-			                   Catch ex As TypeLoadException
-				                   Return False
-			                   End Try
-		                   End Function)
+			Try
+				Return Type IsNot Nothing AndAlso GetType(Object).IsAssignableFrom(Type) AndAlso Type.GetCustomAttributes(False) IsNot Nothing
+			Catch ex As TypeLoadException
+				Return False
+			End Try
+		End Function)
 	End Function
 
 	''' <summary>

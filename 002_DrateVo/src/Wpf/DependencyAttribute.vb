@@ -9,8 +9,8 @@ Namespace Wpf
 
         Public ReadOnly Property DependsOn As String()
 
-        Public Sub New(ParamArray DependsOn As String())
-            Me.DependsOn = DependsOn
+        Public Sub New(ParamArray NewDependsOn As String())
+            _DependsOn = NewDependsOn
         End Sub
 
     End Class
@@ -22,8 +22,8 @@ Namespace Wpf
     Public Class CommandDependencyAttribute
         Inherits DependencyAttribute
 
-        Public Sub New(ParamArray DependsOn As String())
-            MyBase.New(DependsOn)
+        Public Sub New(ParamArray NewDependsOn As String())
+            MyBase.New(NewDependsOn)
         End Sub
 
     End Class

@@ -6,8 +6,8 @@ Namespace Wpf
     Public Class InvalidDependencyException
         Inherits Exception
 
-        Public Sub New(Message As String)
-            MyBase.New(Message)
+        Public Sub New(NewMessage As String)
+            MyBase.New(NewMessage)
         End Sub
 
     End Class
@@ -18,15 +18,8 @@ Namespace Wpf
     Public Class RecursionException
         Inherits InvalidDependencyException
 
-        Public ReadOnly Property RootName As String
-        Public ReadOnly Property PropertyName As String
-        Public ReadOnly Property Path As String()
-
-        Public Sub New(RootName As String, PropertyName As String, Path As IEnumerable(Of String))
-            MyBase.New("Die Abhängigkeiten der Property '" & RootName & "' führen über '" & String.Join(" > ", Path) & "' zurück zu '" & PropertyName & "'.")
-            Me.RootName = RootName
-            Me.PropertyName = PropertyName
-            Me.Path = Path.ToArray
+        Public Sub New(NewRootName As String, NewPropertyName As String, NewPath As IEnumerable(Of String))
+            MyBase.New("Die Abhängigkeiten der Property '" & NewRootName & "' führen über '" & String.Join(" > ", NewPath) & "' zurück zu '" & NewPropertyName & "'.")
         End Sub
 
     End Class

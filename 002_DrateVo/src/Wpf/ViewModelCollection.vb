@@ -10,8 +10,7 @@ Namespace Wpf
         Public ReadOnly Property Collection As ObservableCollection(Of T)
 
         Public Sub New(NewCollection As ObservableCollection(Of T))
-            If NewCollection Is Nothing Then Throw New ArgumentNullException("NewCollection")
-            Me.Collection = NewCollection
+            _Collection = NewCollection
         End Sub
 
     End Class
@@ -26,7 +25,7 @@ Namespace Wpf
         Public Property ViewModel As TViewModel
 
         Public Sub New(NewItem As TItem)
-            Me.Item = NewItem
+            _Item = NewItem
         End Sub
 
     End Class
@@ -38,8 +37,8 @@ Namespace Wpf
         Public ReadOnly Property ViewModel As TViewModel
 
         Public Sub New(NewItem As TItem, NewViewModel As TViewModel)
-            Me.Item = NewItem
-            Me.ViewModel = NewViewModel
+            _Item = NewItem
+            _ViewModel = NewViewModel
         End Sub
 
     End Class
@@ -63,10 +62,9 @@ Namespace Wpf
 
         Public ReadOnly Property ViewModels As ReadOnlyObservableCollection(Of TViewModel)
 
-        Public Sub New(Source As ObservableCollectionSource(Of TItem))
-            If Source Is Nothing Then Throw New ArgumentNullException("Source")
-            ViewModels = New ReadOnlyObservableCollection(Of TViewModel)(Items)
-            AddHandler Source.Collection.CollectionChanged, AddressOf Source_CollectionChanged
+        Public Sub New(NewSource As ObservableCollectionSource(Of TItem))
+            _ViewModels = New ReadOnlyObservableCollection(Of TViewModel)(Items)
+            AddHandler NewSource.Collection.CollectionChanged, AddressOf Source_CollectionChanged
         End Sub
 
         Public Function FindViewModel(Item As TItem) As TViewModel
