@@ -134,7 +134,8 @@ Public NotInheritable Class Helpers
         ' Callback does not run on the calling thread, and UI code must marshal back itself.
         Dim m_Timer = New System.Timers.Timer()
         m_Timer.AutoReset = False
-        m_Timer.Interval = Delay.TotalMilliseconds
+        ' The timer takes no interval of 0, so a zero delay waits its shortest one, 1 ms.
+        m_Timer.Interval = Math.Max(Delay.TotalMilliseconds, 1)
         AddHandler m_Timer.Elapsed,
             Sub(Caller As System.Object, Arguments As System.Timers.ElapsedEventArgs)
                 ' The timer is disposed before Callback runs, so an exception from Callback

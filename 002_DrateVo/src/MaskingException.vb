@@ -53,9 +53,8 @@ Public Class MaskingException
             Dim ItemsEnumerator = NestedException.Data.Values.GetEnumerator
 
             While KeysEnumerator.MoveNext AndAlso ItemsEnumerator.MoveNext
-                ' A key repeated anywhere in the chain makes Dictionary.Add throw
-                ' ArgumentException, which aborts construction.
-                _Data.Add(KeysEnumerator.Current, ItemsEnumerator.Current)
+                ' A key repeated further down the chain keeps the outer exception's value.
+                If Not _Data.ContainsKey(KeysEnumerator.Current) Then _Data.Add(KeysEnumerator.Current, ItemsEnumerator.Current)
             End While
         Next NestedException
         ' Each entry is the type name, a colon, a line break and then the text, with a blank
@@ -88,8 +87,8 @@ Public Class MaskingException
 
 
     ''' <summary>
-    ''' True when obj equals the underlying exception or any exception nested in it, judged by
-    ''' each one's own Equals.
+    ''' True when obj is this wrapper, or equals the underlying exception or any exception nested
+    ''' in it, judged by each one's own Equals.
     ''' </summary>
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         'obj: inf par
@@ -100,7 +99,7 @@ Public Class MaskingException
             End If
         Next NestedException
 
-        Return False
+        Return obj Is Me
     End Function
 
 
@@ -133,6 +132,7 @@ Public Class MaskingException
         End Get
         Set(value As String)
             _UnderlyingException.HelpLink = value 'prp|INC
+            _HelpLink = value
         End Set
     End Property
 

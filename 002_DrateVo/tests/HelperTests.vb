@@ -56,7 +56,7 @@ Public Class HelperTests
 
         Dim Again As New IOException("again", Outer)
         Again.Data("drive") = "D"
-        Assert.Throws(Of ArgumentException)(Function() New MaskingException(Again))
+        Assert.Equal("D", New MaskingException(Again).Data("drive"))
     End Sub
 
     <Fact>
@@ -84,6 +84,9 @@ Public Class HelperTests
                                                            End Sub)
         Assert.True(Called.Wait(5000))
         Assert.NotEqual(CallerThread, CalledThread)
+        Called.Reset()
+        Helpers.AsyncSleep(TimeSpan.Zero, AddressOf Called.Set)
+        Assert.True(Called.Wait(5000))
         Assert.Throws(Of ArgumentOutOfRangeException)(Sub() Helpers.AsyncSleep(TimeSpan.FromSeconds(-1), Sub() Return))
         Assert.Throws(Of ArgumentNullException)(Sub() Helpers.AsyncSleep(TimeSpan.Zero, Nothing))
     End Sub

@@ -25,6 +25,10 @@ Public Class MvvmTests
                 ExtendedChangeIfDifferent(_Town, value, "Town")
             End Set
         End Property
+
+        Public Sub Refresh()
+            OnPropertyChanged(CStr(Nothing))
+        End Sub
     End Class
 
     Private Class PersonViewModel
@@ -130,6 +134,8 @@ Public Class MvvmTests
         VM.Model.Town = "London"
         Assert.Equal({"Title", "Title"}, Names)
         Assert.Equal({"Town"}, VM.Watched)
+        VM.Model.Refresh()
+        Assert.Equal({"Title", "Title", "Title"}, Names)
     End Sub
 
     <Fact>

@@ -89,6 +89,12 @@ Public Class StreamTests
         Buffer.Flush()
         Assert.Equal(New Byte() {68}, Blocks.Last)
         Assert.Equal(1, Source.Flushes)
+        ' A delimiter cut by Flush is not completed by what follows.
+        Source.Receive(69, 13)
+        Buffer.Flush()
+        Source.Receive(10)
+        Buffer.Flush()
+        Assert.Equal({New Byte() {69, 13}, New Byte() {10}}, Blocks.Skip(3))
     End Sub
 
     <Fact>

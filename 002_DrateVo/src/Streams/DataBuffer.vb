@@ -45,22 +45,26 @@ Namespace Streams 'pub !DIR
 
         <DebuggerStepThrough()> _
         Private Sub SourceDataReceived(ByVal sender As Object, ByVal e As BufferDataReceivedEventArgs(Of T))
-            For Each ANewItem In e.Data
-                ' Items are appended before matching, so the delimiter ends up in the block and
-                ' has to be stripped afterwards. Example: delimiter 13 10 with input 65 66 13 10
-                ' gives the block 65 66.
-                CurrentBlock.Append(ANewItem)
+            ' Flush may run on another thread than the source's, so both change CurrentBlock and
+            ' the match state only under this lock.
+            SyncLock Delimiter
+                For Each ANewItem In e.Data
+                    ' Items are appended before matching, so the delimiter ends up in the block and
+                    ' has to be stripped afterwards. Example: delimiter 13 10 with input 65 66 13 10
+                    ' gives the block 65 66.
+                    CurrentBlock.Append(ANewItem)
 
-                ' The match state lives in Delimiter, so a delimiter split across two DataReceived
-                ' calls is still found.
-                If Delimiter.TryMatchNext(ANewItem) Then
-                    Delimiter.Reset()
-                    CurrentBlock.StripEnd(Delimiter.ItemCount)
-                    ' Raised even when the block is empty, as with two delimiters in a row.
-                    OnBlockReceived(CurrentBlock)
-                    CurrentBlock = New DataBlock(Of T)
-                End If
-            Next ANewItem
+                    ' The match state lives in Delimiter, so a delimiter split across two DataReceived
+                    ' calls is still found.
+                    If Delimiter.TryMatchNext(ANewItem) Then
+                        Delimiter.Reset()
+                        CurrentBlock.StripEnd(Delimiter.ItemCount)
+                        ' Raised even when the block is empty, as with two delimiters in a row.
+                        OnBlockReceived(CurrentBlock)
+                        CurrentBlock = New DataBlock(Of T)
+                    End If
+                Next ANewItem
+            End SyncLock
         End Sub
 
 
@@ -69,11 +73,14 @@ Namespace Streams 'pub !DIR
             _Source.Flush()
 
             ' Emits the remaining items that were not followed by a delimiter, including a
-            ' partially matched delimiter.
-            If Not CurrentBlock.Count = 0 Then
-                OnBlockReceived(CurrentBlock)
-                CurrentBlock = New DataBlock(Of T)
-            End If
+            ' partially matched delimiter, whose match then starts over.
+            SyncLock Delimiter
+                If Not CurrentBlock.Count = 0 Then
+                    OnBlockReceived(CurrentBlock)
+                    CurrentBlock = New DataBlock(Of T)
+                    Delimiter.Reset()
+                End If
+            End SyncLock
         End Sub
     End Class
 End Namespace

@@ -22,9 +22,9 @@ Namespace Wpf
       <DebuggerStepThrough()>
       Set(Value As IEnumerable(Of Inline))
         ' Clearing first makes each assignment replace the existing inlines instead of appending
-        ' to them.
+        ' to them; Nothing leaves the block empty.
         Me.Inlines.Clear()
-        Me.Inlines.AddRange(Value)
+        If Value IsNot Nothing Then Me.Inlines.AddRange(Value)
       End Set
     End Property
 

@@ -147,13 +147,20 @@ Namespace Wpf
                     CurrentPath.Push(Prop.Name)
 
                     ' Auf dem Stack kann der Name des Knotens nie vorkommen !
-                    If MainNode.Contains(Prop.Name) Then
+                    If CurrentPath.Skip(1).Contains(Prop.Name) Then
                         ' Reversing the stack lists the path from the root property in push order.
                         Throw New RecursionException(MainNode.Name, Prop.Name, CurrentPath.Reverse)
                     End If
 
                     ' Neuer Knoten
-                    Node.SubDependencies.Add(New DependencyTreeNode(Prop.Name))
+                    Dim SubNode As New DependencyTreeNode(Prop.Name)
+                    Node.SubDependencies.Add(SubNode)
+                    ' Every property that depends on this one is walked on along the same path.
+                    If Dependencies.ContainsKey(Prop.Name) Then
+                        For Each Dep In Dependencies(Prop.Name)
+                            AddDependency(MainNode, CurrentPath, SubNode, Dep.PropertyInfo)
+                        Next
+                    End If
 
                     ' Letztes Blatt wieder entfernen
                     CurrentPath.Pop()
@@ -362,9 +369,14 @@ Namespace Wpf
             ' is ignored.
             If Not ExternalDependencies.TryGetValue(sender, Store) Then Return
             Dim PropDep As List(Of PropertyDependency) = Nothing
-            ' Only names registered for this source continue. Each dependent then goes through
-            ' OnPropertyChanged, so its own dependents follow as well.
-            If Not Store.TryGetValue(e.PropertyName, PropDep) Then Return
+            ' Only names registered for this source continue, and Nothing, which announces all of
+            ' them. Each dependent then goes through OnPropertyChanged, so its own dependents
+            ' follow as well.
+            If e.PropertyName Is Nothing Then
+                PropDep = Store.Values.SelectMany(Function(i) i).Distinct.ToList
+            ElseIf Not Store.TryGetValue(e.PropertyName, PropDep) Then
+                Return
+            End If
 
             ' All listeners will be notified
             For Each Dep In PropDep
@@ -405,8 +417,9 @@ Namespace Wpf
             If Not _EnableRecursiveOnPropertyChanged Then Return
 
             Dim Prop As List(Of PropertyDependency) = Nothing
-            ' A property that nothing depends on stops here.
-            If Not Dependencies.TryGetValue(PropertyName, Prop) Then Return
+            ' A property that nothing depends on stops here, and so does Nothing, which has already
+            ' announced every property.
+            If PropertyName Is Nothing OrElse Not Dependencies.TryGetValue(PropertyName, Prop) Then Return
             ' Dependents are notified transitively through the recursive call below, so declared
             ' dependencies must not form a cycle.
             For Each Dep In Prop
