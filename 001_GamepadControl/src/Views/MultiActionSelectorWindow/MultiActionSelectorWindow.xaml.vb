@@ -23,7 +23,8 @@ Public Class MultiActionSelectorWindow
     Private RightStickDirection As Direction? = Nothing
     Private DPadStickDirection As Direction? = Nothing
     ''' <summary>
-    ''' Confirm and cancel act on release. A counts as pressed only while something is selected.
+    ''' Confirm and cancel act on release. A press counts only while something is selected, and
+    ''' its release closes the window even when the selection has since gone.
     ''' </summary>
     Private AButtonIsDown As Boolean = False
     Private BButtonIsDown As Boolean = False
@@ -50,7 +51,7 @@ Public Class MultiActionSelectorWindow
     Public Sub Intercept(SenderGamepad As GamepadControl.GamepadData.Gamepad, State As GamepadControl.XInput.IGamepadState) Implements GamepadControl.GamepadData.ITemporaryGamepadStateInterceptor.Intercept
         If ViewModel.CurrentSelectionIndex <> -1 AndAlso State.GetButtonIsDown(XInput.Button.A) Then
             AButtonIsDown = True
-        ElseIf AButtonIsDown = True Then
+        ElseIf AButtonIsDown = True AndAlso Not State.GetButtonIsDown(XInput.Button.A) Then
             InvokeSelectedAction(SenderGamepad)
             Close()
             Return
