@@ -57,10 +57,10 @@ Namespace Extensions
 
             Dim Results As New List(Of List(Of T))
 
-            Dim PossibilitiesB As New List(Of List(Of T))(Count)
+            Dim Possibilities As New List(Of List(Of T))(Count)
 
             For i As Integer = 0 To Count - 1
-                PossibilitiesB.Add(New List(Of T)(New T() {TargetList(i)}))
+                Possibilities.Add(New List(Of T)(New T() {TargetList(i)}))
             Next
 
             Dim PossibilitiesCount As Integer = Count
@@ -69,12 +69,12 @@ Namespace Extensions
                 ' Capacity is the exact count for this round. With 4 items the rounds hold 4 * 3 =
                 ' 12, 12 * 2 = 24 and 24 * 1 = 24 lists.
                 Results = New List(Of List(Of T))(PossibilitiesCount * (Count - i))
-                For j = 0 To PossibilitiesB.Count - 1
+                For j = 0 To Possibilities.Count - 1
                     For Each X In TargetList
                         ' Only items not yet in the partial ordering extend it, which keeps each
                         ' item once per permutation.
-                        If Not PossibilitiesB(j).Contains(X) Then
-                            Dim NewItemList As New List(Of T)(PossibilitiesB(j))
+                        If Not Possibilities(j).Contains(X) Then
+                            Dim NewItemList As New List(Of T)(Possibilities(j))
                             NewItemList.Add(X)
                             Results.Add(NewItemList)
                         End If
@@ -82,12 +82,12 @@ Namespace Extensions
                 Next
                 ' Each round extends every partial ordering by one item. After the last round,
                 ' Results holds the full-length orderings.
-                PossibilitiesB = Results
-                PossibilitiesCount = PossibilitiesB.Count
+                Possibilities = Results
+                PossibilitiesCount = Possibilities.Count
             Next
 
             ' With a single item no round runs, and its one-item list is the only ordering.
-            Return PossibilitiesB
+            Return Possibilities
         End Function
 
         ''' <summary>
@@ -382,7 +382,7 @@ Namespace Extensions
 
             Private Items As IEnumerable(Of T)
             Private ItemsEnumerator As IEnumerator(Of T)
-            Private ItemsLegth As Integer
+            Private ItemsLength As Integer
             Private SliceSize As Integer
             Private SkipRemainder As Boolean
             Private RightAlign As Boolean
@@ -398,7 +398,7 @@ Namespace Extensions
                 ' Right alignment needs the total length up front. The source is counted once here
                 ' and then enumerated again through ItemsEnumerator, so it must yield the same
                 ' items both times.
-                If RightAlign Then ItemsLegth = Items.Count
+                If RightAlign Then ItemsLength = Items.Count
             End Sub
 
             Public ReadOnly Property Current As List(Of T) Implements IEnumerator(Of List(Of T)).Current
@@ -417,27 +417,27 @@ Namespace Extensions
 
             Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
                 If ItemsEnumerator Is Nothing Then Throw New ObjectDisposedException(Me.GetType.Name)
-                Dim SlicesToDo As Integer
+                Dim ItemsToTake As Integer
                 ' CurrentSlice is Nothing before the first slice, so this branch sizes the leading
                 ' partial slice. With 7 items and size 3, that is 7 Mod 3 = 1 item. A length that
                 ' divides evenly gets a full first slice.
                 If RightAlign AndAlso CurrentSlice Is Nothing Then
-                    SlicesToDo = ItemsLegth Mod SliceSize
-                    If SlicesToDo = 0 Then
-                        SlicesToDo = SliceSize
+                    ItemsToTake = ItemsLength Mod SliceSize
+                    If ItemsToTake = 0 Then
+                        ItemsToTake = SliceSize
                     ElseIf RightAlign AndAlso SkipRemainder Then
-                        For k = 1 To SlicesToDo
+                        For k = 1 To ItemsToTake
                             If Not ItemsEnumerator.MoveNext Then Exit For
                         Next
-                        SlicesToDo = SliceSize
+                        ItemsToTake = SliceSize
                     End If
                 Else
-                    SlicesToDo = SliceSize
+                    ItemsToTake = SliceSize
                 End If
 
                 Dim NewSlice As New List(Of T)
 
-                For i = 1 To SlicesToDo
+                For i = 1 To ItemsToTake
                     If Not ItemsEnumerator.MoveNext Then Exit For
                     NewSlice.Add(ItemsEnumerator.Current)
                 Next
