@@ -25,7 +25,7 @@ Friend Class CompareEqualityMethodCollection
 
 	<DebuggerStepThrough()> _
 	Public Shared _
-	  Function GetFields(ByVal Generator As ILGenerator, ByVal TargetType As Type) As Field
+	  Function GetField(ByVal Generator As ILGenerator, ByVal TargetType As Type) As Field
 		Dim Result As New Field
 		If Not (TryFind(Generator, Result)) Then
 			Result = New Field(New WeakReference(Of ILGenerator)(Generator), New WeakReference(Of LocalBuilder)(Generator.DeclareLocal(TargetType)))

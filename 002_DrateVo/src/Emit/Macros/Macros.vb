@@ -71,10 +71,10 @@ Public Module Macros
 			If (Method Is Nothing) Then
 				' The second value goes into a local so the first, now on top, can be boxed. Then
 				' it is reloaded and boxed, and Object.Equals compares the two boxes.
-				Dim Fields = CompareEqualityMethodCollection.GetFields(Target, TypeOfValues)
-				Target.Stloc(Fields.TargetLocal.Target)
+				Dim Field = CompareEqualityMethodCollection.GetField(Target, TypeOfValues)
+				Target.Stloc(Field.TargetLocal.Target)
 				Target.Box(TypeOfValues)
-				Target.Ldloc(Fields.TargetLocal.Target)
+				Target.Ldloc(Field.TargetLocal.Target)
 				Target.Box(TypeOfValues)
 				Target.Call(PredefinedMembers.System.[Object].Equals_Object_Object)
 			Else
@@ -136,14 +136,14 @@ Public Module Macros
 		End Select
 		' A static accessor has the handler in argument 0. An instance accessor has Me in argument
 		' 0 and the handler in argument 1.
-		Dim HasThis As CallingConventions
+		Dim CallingConvention As CallingConventions
 		If (IsStatic) Then
 			EventFieldAttributes = EventFieldAttributes Or FieldAttributes.Static
 			' A static method cannot be virtual, so the vtable flags are dropped for static accessors.
 			EventMethodAttributes = (EventMethodAttributes Or MethodAttributes.Static) And Not (MethodAttributes.VtableLayoutMask Or MethodAttributes.Final Or MethodAttributes.Virtual)
-			HasThis = CallingConventions.Standard
+			CallingConvention = CallingConventions.Standard
 		Else
-			HasThis = CallingConventions.HasThis
+			CallingConvention = CallingConventions.HasThis
 		End If
 
 		' EventName & "Event" matches the name VB gives its own hidden event fields.
@@ -152,13 +152,13 @@ Public Module Macros
 		  DelegateType, _
 		  EventFieldAttributes)
 
-		Dim AddHandler_EventArgs = Target.DefineMethod( _
+		Dim AddHandlerMethod = Target.DefineMethod( _
 		  String.Concat("add_", EventName), _
 		  EventMethodAttributes, _
-		  HasThis, _
+		  CallingConvention, _
 		  GetType(Void), _
 		  {DelegateType})
-		Dim AddHandlerGenerator = AddHandler_EventArgs.GetILGenerator
+		Dim AddHandlerGenerator = AddHandlerMethod.GetILGenerator
 		If (IsStatic) Then
 			AddHandlerGenerator.Ldsfld(EventField)
 			AddHandlerGenerator.Ldarg_0()
@@ -180,13 +180,13 @@ Public Module Macros
 			AddHandlerGenerator.Ret()
 		End If
 
-		Dim RemoveHandler_EventArgs = Target.DefineMethod( _
+		Dim RemoveHandlerMethod = Target.DefineMethod( _
 		  String.Concat("remove_", EventName), _
 		  EventMethodAttributes, _
-		  HasThis, _
+		  CallingConvention, _
 		  GetType(Void), _
 		  {DelegateType})
-		Dim RemoveHandlerGenerator = RemoveHandler_EventArgs.GetILGenerator()
+		Dim RemoveHandlerGenerator = RemoveHandlerMethod.GetILGenerator()
 		If (IsStatic) Then
 			RemoveHandlerGenerator.Ldsfld(EventField)
 			RemoveHandlerGenerator.Ldarg_0()
@@ -209,14 +209,14 @@ Public Module Macros
 
 		' No raise method is attached. Callers raise the event through EventField.
 		Dim EventMember = Target.DefineEvent(EventName, EventAttributes.None, DelegateType)
-		EventMember.SetAddOnMethod(AddHandler_EventArgs)
-		EventMember.SetRemoveOnMethod(RemoveHandler_EventArgs)
+		EventMember.SetAddOnMethod(AddHandlerMethod)
+		EventMember.SetRemoveOnMethod(RemoveHandlerMethod)
 
 		Return New EmitEvent( _
 		  EventMember, _
 		  EventField, _
-		  AddHandler_EventArgs, _
-		  RemoveHandler_EventArgs)
+		  AddHandlerMethod, _
+		  RemoveHandlerMethod)
 	End Function
 #End Region
 
