@@ -9,7 +9,7 @@ Public Class MaskingException
     Private _UnderlyingException As Exception
     Public ReadOnly Property UnderlyingException As Exception
         Get
-            Return _UnderlyingException 'pub prp
+            Return _UnderlyingException
         End Get
     End Property
 
@@ -21,15 +21,13 @@ Public Class MaskingException
 
     ''' <summary>Creates a new <see cref="MaskingException"/> to act as a masking exception for an underlying exception.</summary>
     Public Sub New(ByVal NewUnderlyingException As Exception)
-        'NewUnderlyingException: pub par
+        MyBase.New()
 
-        MyBase.New() 'cons
-
-        '#META|Die base.New()-Überladung wird nicht aufgerufen, weil als Base-Exception stattdessen eine andere ausgegeben wird.
+        'Die base.New()-Überladung wird nicht aufgerufen, weil als Base-Exception stattdessen eine andere ausgegeben wird.
 
         _UnderlyingException = NewUnderlyingException
 
-        'Um den #INCOMPLETE#Base-Fake zu vervollständigen, wird ein Hack benötigt. Ansonsten gibt es keine Möglichkeit, die nötigen Daten
+        'Um den Base-Fake zu vervollständigen, wird ein Hack benötigt. Ansonsten gibt es keine Möglichkeit, die nötigen Daten
         'zur Verfügung zu stellen, ohne dass diese hier neu zusammengebastelt werden müssen.
         GetType(Exception).GetField("_innerException", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(Me, _UnderlyingException)
 
@@ -44,7 +42,7 @@ Public Class MaskingException
 
         Loop While CurrentException IsNot Nothing
 
-        '#INCOMPLETE|Die Data-Collection wird neu erstellt, denn die gemerge'te Data-Collection soll unverändert bleiben.
+        'Die Data-Collection wird neu erstellt, denn die gemerge'te Data-Collection soll unverändert bleiben.
         For Each NestedException As Exception In NestedExceptions
             ' Keys and Values are walked in step, so each key is paired with the value at the
             ' same position. This relies on both enumerating in the same order.
@@ -72,8 +70,6 @@ Public Class MaskingException
 
     ''' <summary>Joins the strings returned for every exception using the <paramref name="Selector"/>.</summary>
     Private Function JoinAllStrings(ByVal Selector As Func(Of Exception, String)) As String
-        'Selector: inf par
-
         Return String.Join(Environment.NewLine & Environment.NewLine, NestedExceptions.Select(Function(i) i.GetType.Name & ":" & Environment.NewLine & Selector(i)))
     End Function
 
@@ -81,7 +77,7 @@ Public Class MaskingException
     Private _Data As New Dictionary(Of Object, Object)
     Public Overrides ReadOnly Property Data As System.Collections.IDictionary
         Get
-            Return _Data 'pub prp
+            Return _Data
         End Get
     End Property
 
@@ -91,8 +87,6 @@ Public Class MaskingException
     ''' in it, judged by each one's own Equals.
     ''' </summary>
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
-        'obj: inf par
-
         For Each NestedException As Exception In NestedExceptions
             If NestedException.Equals(obj) Then
                 Return True
@@ -107,11 +101,11 @@ Public Class MaskingException
     ''' Returns the underlying exception itself, not the innermost exception of its chain.
     ''' </summary>
     Public Overrides Function GetBaseException() As System.Exception
-        Return _UnderlyingException 'pub met|GEN BT !META#Die "eigentliche" BaseException ist nicht aufzufinden.
+        Return _UnderlyingException 'Die "eigentliche" BaseException ist nicht aufzufinden.
     End Function
 
     Public Overrides Function GetHashCode() As Integer
-        Return _UnderlyingException.GetHashCode 'pub met
+        Return _UnderlyingException.GetHashCode
     End Function
 
 
@@ -119,19 +113,16 @@ Public Class MaskingException
     ''' Writes the underlying exception's data, not the merged values held here.
     ''' </summary>
     Public Overrides Sub GetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
-        'info: unk par META#Bin mir beim Typ nicht sicher.
-        'context: unk par META#Bin mir beim Typ nicht sicher.
-
-        _UnderlyingException.GetObjectData(info, context) 'm3t|INC
+        _UnderlyingException.GetObjectData(info, context)
     End Sub
 
 
     Public Overrides Property HelpLink As String
         Get
-            Return _HelpLink 'pub prp
+            Return _HelpLink
         End Get
         Set(value As String)
-            _UnderlyingException.HelpLink = value 'prp|INC
+            _UnderlyingException.HelpLink = value
             _HelpLink = value
         End Set
     End Property
@@ -141,7 +132,7 @@ Public Class MaskingException
     Private _Message As String
     Public Overrides ReadOnly Property Message As String
         Get
-            Return _Message 'pub prp
+            Return _Message
         End Get
     End Property
 
@@ -149,10 +140,10 @@ Public Class MaskingException
     Private _Source As String
     Public Overrides Property Source As String
         Get
-            Return _Source 'pub prp
+            Return _Source
         End Get
         Set(value As String)
-            _Source = value 'prp|INC
+            _Source = value
         End Set
     End Property
 
@@ -160,12 +151,12 @@ Public Class MaskingException
     Private _StackTrace As String
     Public Overrides ReadOnly Property StackTrace As String
         Get
-            Return _StackTrace 'pub prp !META#Jede Exception hat ihren eigenen StackTrace.
+            Return _StackTrace 'Jede Exception hat ihren eigenen StackTrace.
         End Get
     End Property
 
     Private ToStringResult As String
     Public Overrides Function ToString() As String
-        Return ToStringResult 'prp
+        Return ToStringResult
     End Function
 End Class

@@ -8,28 +8,28 @@ Public Class NopeException
     <DebuggerStepThrough()>
     Public Sub New()
 
-        MyBase.New("Nope.") 'cons
+        MyBase.New("Nope.")
 
     End Sub
 
     <DebuggerStepThrough()>
     Public Sub New(ByVal NewNopeMessage As String)
 
-        MyBase.New("Nope. " & NewNopeMessage) 'cons
+        MyBase.New("Nope. " & NewNopeMessage)
 
     End Sub
 
     <DebuggerStepThrough()>
     Public Sub New(ByVal NewInnerException As Exception)
 
-        MyBase.New("Nope.", NewInnerException) 'cons
+        MyBase.New("Nope.", NewInnerException)
 
     End Sub
 
     <DebuggerStepThrough()>
     Public Sub New(ByVal NewNopeMessage As String, ByVal NewInnerException As Exception)
 
-        MyBase.New("Nope. " & NewNopeMessage, NewInnerException) 'cons
+        MyBase.New("Nope. " & NewNopeMessage, NewInnerException)
 
     End Sub
 

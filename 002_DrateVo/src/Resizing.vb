@@ -1,11 +1,11 @@
 ''' <summary>
 ''' Holds shared helpers only; the private constructor keeps it from being instantiated.
 ''' </summary>
-Public NotInheritable Class Resizing 'pub inf|STC
+Public NotInheritable Class Resizing
     Private Sub New()
     End Sub
 
-    Public Enum ResizeMode 'pub enm
+    Public Enum ResizeMode
         ''' <summary>Fit the source completely into the target rectangle, keeping the source aspect ratio.</summary>
         Uniform = 1
         ''' <summary>Completely fill the target rectangle possibly cropping the source image.</summary>

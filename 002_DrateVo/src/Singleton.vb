@@ -8,7 +8,7 @@ Public MustInherit Class Singleton(Of T As New)
             If _Instance Is Nothing Then
                 _Instance = New T
             End If
-            Return _Instance 'pub prp prv
+            Return _Instance
         End Get
     End Property
     Private Shared _Instance As T

@@ -1,4 +1,4 @@
-Namespace Results 'pub !DIR
+Namespace Results
     ''' <summary>
     ''' The parameterless constructor marks success with no error. Passing an error marks failure,
     ''' even when that error is Nothing.
@@ -10,23 +10,23 @@ Namespace Results 'pub !DIR
         Public ReadOnly Property [Error] As TError Implements IErroredResult(Of TError).Error
             <DebuggerStepThrough()>
             Get
-                Return _Error 'pub prp
+                Return _Error
             End Get
         End Property
         Private _Error As TError
 
         <DebuggerStepThrough()> _
-        Public Sub New() 'pub con
+        Public Sub New()
 
-            MyBase.New(True) 'm3t|GEN CRD interface mismatch
+            MyBase.New(True)
 
         End Sub
 
 
         <DebuggerStepThrough()> _
-        Public Sub New(ByVal NewError As TError) 'pub con
+        Public Sub New(ByVal NewError As TError)
 
-            MyBase.New(False) 'm3t|GEN CRD interface mismatch
+            MyBase.New(False)
             _Error = NewError
 
         End Sub

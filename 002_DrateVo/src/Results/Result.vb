@@ -1,4 +1,4 @@
-Namespace Results 'pub !DIR
+Namespace Results
     ''' <summary>
     ''' Success is fixed at construction; derived results choose it in their own constructors.
     ''' </summary>
@@ -8,7 +8,7 @@ Namespace Results 'pub !DIR
         Public ReadOnly Property Success As Boolean Implements IResult.Success
             <DebuggerStepThrough()>
             Get
-                Return _Success 'pub prp m3t|GEN CRD interface mismatch
+                Return _Success
             End Get
         End Property
         Private _Success As Boolean
@@ -16,7 +16,7 @@ Namespace Results 'pub !DIR
         <DebuggerStepThrough()>
         Public Sub New(ByVal NewSuccess As Boolean)
 
-            _Success = NewSuccess 'cons
+            _Success = NewSuccess
 
         End Sub
 

@@ -1,4 +1,4 @@
-Namespace Results 'pub !DIR
+Namespace Results
     ''' <summary>
     ''' Holds either a value or an error, and the side not set keeps its type's default.
     ''' </summary>
@@ -10,7 +10,7 @@ Namespace Results 'pub !DIR
         Public ReadOnly Property Value As TValue Implements IValuedResult(Of TValue).Value
             <DebuggerStepThrough()>
             Get
-                Return _Value 'pub prp
+                Return _Value
             End Get
         End Property
         Private _Value As TValue
@@ -18,7 +18,7 @@ Namespace Results 'pub !DIR
         Public ReadOnly Property [Error] As TError Implements IErroredResult(Of TError).Error
             <DebuggerStepThrough()>
             Get
-                Return _Error 'pub prp
+                Return _Error
             End Get
         End Property
         Private _Error As TError
@@ -26,16 +26,16 @@ Namespace Results 'pub !DIR
         <DebuggerStepThrough()>
         Public Sub New(ByVal NewValue As TValue)
 
-            MyBase.New(True) 'cons m3t|GEN CRD interface mismatch
-            _Value = NewValue 'm3t|GEN CRD interface mismatch
+            MyBase.New(True)
+            _Value = NewValue
 
         End Sub
 
         <DebuggerStepThrough()>
         Public Sub New(ByVal NewError As TError)
 
-            MyBase.New(False) 'cons m3t|GEN CRD interface mismatch
-            _Error = NewError 'm3t|GEN CRD interface mismatch
+            MyBase.New(False)
+            _Error = NewError
 
         End Sub
 
@@ -46,7 +46,7 @@ Namespace Results 'pub !DIR
 
             ' Needed when TValue and TError are the same type, where the two single-argument
             ' constructors cannot be told apart. Success then picks the side.
-            MyBase.New(Success) 'cons m3t|GEN CRD interface mismatch
+            MyBase.New(Success)
 
             If Success Then
                 ' DirectCast throws InvalidCastException when Undefined is not of the chosen type.

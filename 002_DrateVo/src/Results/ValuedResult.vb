@@ -1,4 +1,4 @@
-Namespace Results 'pub !DIR
+Namespace Results
     ''' <summary>
     ''' Successful only when built with a value; the parameterless constructor marks failure.
     ''' </summary>
@@ -9,19 +9,19 @@ Namespace Results 'pub !DIR
         Public ReadOnly Property Value As TValue Implements IValuedResult(Of TValue).Value
             <DebuggerStepThrough()>
             Get
-                Return _Value 'pub prp m3t|GEN CRD interface mismatch
+                Return _Value
             End Get
         End Property
         Private _Value As TValue
 
         <DebuggerStepThrough()>
         Public Sub New()
-            MyBase.New(False) 'cons
+            MyBase.New(False)
         End Sub
 
         <DebuggerStepThrough()>
         Public Sub New(ByVal NewValue As TValue)
-            MyBase.New(True) 'cons
+            MyBase.New(True)
             _Value = NewValue
         End Sub
 

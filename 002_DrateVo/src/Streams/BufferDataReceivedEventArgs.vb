@@ -1,4 +1,4 @@
-Namespace Streams 'pub !DIR
+Namespace Streams
     ''' <summary>
     ''' Keeps the given sequence reference without copying it.
     ''' </summary>
@@ -8,14 +8,14 @@ Namespace Streams 'pub !DIR
         Public ReadOnly Property Data As IEnumerable(Of T)
             <DebuggerStepThrough()>
             Get
-                Return _Data 'pub prp <STRM2PRP>
+                Return _Data
             End Get
         End Property
         Private _Data As IEnumerable(Of T)
 
         <DebuggerStepThrough()>
         Public Sub New(ByVal NewData As IEnumerable(Of T))
-            _Data = NewData 'cons
+            _Data = NewData
         End Sub
     End Class
 End Namespace

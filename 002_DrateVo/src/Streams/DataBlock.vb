@@ -1,20 +1,20 @@
-Namespace Streams 'pub !DIR<!MOD!IMPLEMENTATION>
+Namespace Streams
     ''' <summary>
     ''' Collects items of the block currently being received.
     ''' </summary>
-    Friend Class DataBlock(Of T) 'pub cla
+    Friend Class DataBlock(Of T)
         Private InnerList As List(Of T)
 
         Public ReadOnly Property Count As Integer
             <DebuggerStepThrough()>
             Get
-                Return InnerList.Count 'pub prp
+                Return InnerList.Count
             End Get
         End Property
 
         <DebuggerStepThrough()>
         Public Sub New()
-            InnerList = New List(Of T) 'pub con
+            InnerList = New List(Of T)
         End Sub
         <DebuggerStepThrough()>
         Private Sub New(ByVal NewItems As IEnumerable(Of T))
@@ -22,7 +22,7 @@ Namespace Streams 'pub !DIR<!MOD!IMPLEMENTATION>
         End Sub
 
         <DebuggerStepThrough()>
-        Public Sub Append(ByVal Value As T) 'pub met
+        Public Sub Append(ByVal Value As T)
             InnerList.Add(Value)
         End Sub
 
@@ -31,14 +31,14 @@ Namespace Streams 'pub !DIR<!MOD!IMPLEMENTATION>
         ''' </summary>
         <DebuggerStepThrough()>
         Public Function ToArray() As T()
-            Return InnerList.ToArray 'pub met
+            Return InnerList.ToArray
         End Function
 
         ''' <summary>
         ''' Removes everything from Index to the end; Index must lie between 0 and Count.
         ''' </summary>
         <DebuggerStepThrough()>
-        Public Sub StripAt(ByVal Index As Integer) 'pub met
+        Public Sub StripAt(ByVal Index As Integer)
             InnerList.RemoveRange(Index, InnerList.Count - Index)
         End Sub
 
@@ -47,7 +47,7 @@ Namespace Streams 'pub !DIR<!MOD!IMPLEMENTATION>
         ''' Count must not exceed the current count.
         ''' </summary>
         <DebuggerStepThrough()>
-        Public Sub StripEnd(ByVal Count As Integer) 'pub met
+        Public Sub StripEnd(ByVal Count As Integer)
             InnerList.RemoveRange(InnerList.Count - Count, Count)
         End Sub
     End Class

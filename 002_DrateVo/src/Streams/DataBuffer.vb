@@ -1,10 +1,10 @@
-Namespace Streams 'pub !DIR
+Namespace Streams
     ''' <summary>
     ''' Cuts the source's data into blocks at each occurrence of the delimiter and raises
     ''' BlockReceived with the block minus the delimiter.
     ''' </summary>
-    Public Class DataBuffer(Of T) 'pub cla
-        Public Event BlockReceived As EventHandler(Of BufferDataReceivedEventArgs(Of T)) 'pub evt
+    Public Class DataBuffer(Of T)
+        Public Event BlockReceived As EventHandler(Of BufferDataReceivedEventArgs(Of T))
 
         <DebuggerStepThrough()>
         Private Sub OnBlockReceived(ByVal Block As DataBlock(Of T))
@@ -16,7 +16,7 @@ Namespace Streams 'pub !DIR
         Public ReadOnly Property Source As IDataBufferSource(Of T)
             <DebuggerStepThrough()>
             Get
-                Return _Source 'pub prp
+                Return _Source
             End Get
         End Property
         Private _Source As IDataBufferSource(Of T)
@@ -24,7 +24,7 @@ Namespace Streams 'pub !DIR
         Public ReadOnly Property DelimiterData As IEnumerable(Of T)
             <DebuggerStepThrough()>
             Get
-                Return _DelimiterData 'pub prp
+                Return _DelimiterData
             End Get
         End Property
         Private _DelimiterData As IEnumerable(Of T)
@@ -69,7 +69,7 @@ Namespace Streams 'pub !DIR
 
 
         <DebuggerStepThrough()>
-        Public Sub Flush() 'pub met
+        Public Sub Flush()
             _Source.Flush()
 
             ' Emits the remaining items that were not followed by a delimiter, including a

@@ -1,4 +1,4 @@
-Namespace Streams 'pub !DIR<!MOD>
+Namespace Streams
     ''' <summary>
     ''' Matches the delimiter one incoming item per call, keeping its position between calls.
     ''' </summary>

@@ -1,4 +1,4 @@
-Namespace Streams 'pub !DIR
+Namespace Streams
     ''' <summary>
     ''' This is a separate type from System.IO.EndOfStreamException, so a Catch for one does not
     ''' catch the other.
@@ -9,14 +9,14 @@ Namespace Streams 'pub !DIR
         <DebuggerStepThrough()>
         Public Sub New()
 
-            MyBase.New("Der Stream ist bereits zu Ende gelesen.") 'cons
+            MyBase.New("Der Stream ist bereits zu Ende gelesen.")
 
         End Sub
 
         <DebuggerStepThrough()>
         Public Sub New(ByVal NewMessage As String)
 
-            MyBase.New(NewMessage) 'cons
+            MyBase.New(NewMessage)
 
         End Sub
 

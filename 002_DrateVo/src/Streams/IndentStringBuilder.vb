@@ -1,19 +1,19 @@
-Namespace Streams 'pub !DIR
+Namespace Streams
     ''' <summary>
     ''' Wraps a StringBuilder and prefixes indentation only in the AppendLine overloads that take
     ''' text.
     ''' </summary>
-    Public Class IndentStringBuilder 'pub cla
+    Public Class IndentStringBuilder
 
         Public Property IndentLevel As Integer
             <DebuggerStepThrough()>
             Get
-                Return _IndentLevel 'pub prp
+                Return _IndentLevel
             End Get
             <DebuggerStepThrough()>
             Set(ByVal value As Integer)
                 If value < 0 Then Throw New ArgumentOutOfRangeException("value", value, "Die Einrückung darf nicht negativ sein.")
-                _IndentLevel = value 'prp
+                _IndentLevel = value
             End Set
         End Property
         Private _IndentLevel As Integer = 0
@@ -21,7 +21,7 @@ Namespace Streams 'pub !DIR
         Public Property IndentationsPerLevel As Integer
             <DebuggerStepThrough()>
             Get
-                Return _IndentationsPerLevel 'pub prp
+                Return _IndentationsPerLevel
             End Get
             <DebuggerStepThrough()>
             Set(ByVal value As Integer)
@@ -38,7 +38,7 @@ Namespace Streams 'pub !DIR
 
         Public ReadOnly Property Length As Integer
             Get
-                Return SB.Length 'pub prp
+                Return SB.Length
             End Get
         End Property
 
@@ -48,7 +48,7 @@ Namespace Streams 'pub !DIR
         ''' </summary>
         Default Public Property Chars(ByVal Index As Integer) As Char
             Get
-                Return SB(Index) 'pub prp
+                Return SB(Index)
             End Get
             Set(ByVal value As Char)
                 SB(Index) = value
@@ -78,7 +78,7 @@ Namespace Streams 'pub !DIR
         End Sub
 
         <DebuggerStepThrough()>
-        Public Sub AppendIndentation() 'pub met
+        Public Sub AppendIndentation()
 
             ' Level times characters per level. For example, level 2 at 4 per level gives 8
             ' spaces.
@@ -91,14 +91,14 @@ Namespace Streams 'pub !DIR
         ''' line.
         ''' </summary>
         <DebuggerStepThrough()>
-        Public Sub Append(ByVal Value As String) 'pub met
+        Public Sub Append(ByVal Value As String)
 
             SB.Append(Value)
 
         End Sub
 
         <DebuggerStepThrough()>
-        Public Sub Append(ByVal Value As String, ByVal ParamArray Args() As Object) 'pub met
+        Public Sub Append(ByVal Value As String, ByVal ParamArray Args() As Object)
 
             ' String.Format throws FormatException when Value has placeholders that Args cannot
             ' fill.
@@ -107,7 +107,7 @@ Namespace Streams 'pub !DIR
         End Sub
 
         <DebuggerStepThrough()>
-        Public Sub AppendLine() 'pub met
+        Public Sub AppendLine()
 
             ' An empty line gets no indentation.
             SB.AppendLine()
@@ -115,7 +115,7 @@ Namespace Streams 'pub !DIR
         End Sub
 
         <DebuggerStepThrough()>
-        Public Sub AppendLine(ByVal Value As String) 'pub met
+        Public Sub AppendLine(ByVal Value As String)
 
             AppendIndentation()
 
@@ -133,7 +133,7 @@ Namespace Streams 'pub !DIR
         End Sub
 
         <DebuggerStepThrough()>
-        Public Overrides Function ToString() As String 'met
+        Public Overrides Function ToString() As String
 
             Return SB.ToString
 

@@ -1,18 +1,18 @@
 Imports System.IO.Ports
 
-Namespace Streams 'pub !DIR
+Namespace Streams
     ''' <summary>
     ''' Feeds bytes from a SerialPort into a DataBuffer.
     ''' </summary>
     Public Class SerialPortDataSource
         Implements IDataBufferSource(Of Byte)
 
-        Public Event DataReceived As EventHandler(Of BufferDataReceivedEventArgs(Of Byte)) Implements IDataBufferSource(Of Byte).DataReceived 'pub evt
+        Public Event DataReceived As EventHandler(Of BufferDataReceivedEventArgs(Of Byte)) Implements IDataBufferSource(Of Byte).DataReceived
 
         Public ReadOnly Property Port As SerialPort
             <DebuggerStepThrough()>
             Get
-                Return _Port 'pub prp
+                Return _Port
             End Get
         End Property
         Private _Port As SerialPort
@@ -21,7 +21,7 @@ Namespace Streams 'pub !DIR
         Public Sub New(ByVal NewPort As SerialPort)
             If NewPort Is Nothing Then Throw New ArgumentNullException("NewPort")
 
-            _Port = NewPort 'cons
+            _Port = NewPort
 
             ' SerialPort raises DataReceived on a secondary thread, so DataReceived here fires
             ' there too.
@@ -51,13 +51,13 @@ Namespace Streams 'pub !DIR
         End Sub
 
         <DebuggerStepThrough()>
-        Public Sub Flush() Implements IDataBufferSource(Of Byte).Flush 'pub met <STRM3INT>
+        Public Sub Flush() Implements IDataBufferSource(Of Byte).Flush
             ' Reads whatever is pending right now on the calling thread.
             ReadPortBytes()
         End Sub
 
         <DebuggerStepThrough()>
-        Public Function CompareData(ByVal Item1 As Byte, ByVal Item2 As Byte) As Boolean Implements IDataBufferSource(Of Byte).CompareData 'pub met <STRM3INT>
+        Public Function CompareData(ByVal Item1 As Byte, ByVal Item2 As Byte) As Boolean Implements IDataBufferSource(Of Byte).CompareData
             ' Plain byte equality.
             Return Item1 = Item2
         End Function
