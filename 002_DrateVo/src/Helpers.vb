@@ -56,7 +56,7 @@ Public NotInheritable Class Helpers
         ' The Static method is built once, in the module of the assembly that makes the first
         ' call, and reused afterwards. Its body returns the object reference itself as a
         ' native integer.
-        Static am As System.Reflection.Emit.DynamicMethod = New System.Reflection.Emit.DynamicMethod("GetObjectAddress", GetType(IntPtr), New Type() {GetType(Object)}, System.Reflection.Assembly.GetCallingAssembly.ManifestModule).ButAlso(
+        Static AddressMethod As System.Reflection.Emit.DynamicMethod = New System.Reflection.Emit.DynamicMethod("GetObjectAddress", GetType(IntPtr), New Type() {GetType(Object)}, System.Reflection.Assembly.GetCallingAssembly.ManifestModule).ButAlso(
         Sub(i As System.Reflection.Emit.DynamicMethod)
             With i.GetILGenerator
                 .Ldarg_0()
@@ -66,7 +66,7 @@ Public NotInheritable Class Helpers
         End Sub)
         ' The garbage collector can move the object, so the address holds only while the
         ' object stays in place.
-        Return DirectCast(am.Invoke(Nothing, New Object() {Value}), IntPtr)
+        Return DirectCast(AddressMethod.Invoke(Nothing, New Object() {Value}), IntPtr)
     End Function
 
     ''' <summary>

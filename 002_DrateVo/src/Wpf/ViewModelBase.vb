@@ -416,13 +416,13 @@ Namespace Wpf
             ' Sonst immer auslösen
             If Not _EnableRecursiveOnPropertyChanged Then Return
 
-            Dim Prop As List(Of PropertyDependency) = Nothing
+            Dim PropDep As List(Of PropertyDependency) = Nothing
             ' A property that nothing depends on stops here, and so does Nothing, which has already
             ' announced every property.
-            If PropertyName Is Nothing OrElse Not Dependencies.TryGetValue(PropertyName, Prop) Then Return
+            If PropertyName Is Nothing OrElse Not Dependencies.TryGetValue(PropertyName, PropDep) Then Return
             ' Dependents are notified transitively through the recursive call below, so declared
             ' dependencies must not form a cycle.
-            For Each Dep In Prop
+            For Each Dep In PropDep
 
                 If Dep.IsCommand Then ' OnCanExecuteChanged
                     ' Ziel-Objekt

@@ -173,17 +173,17 @@ Namespace Wpf.Converters
     ''' <param name="AbsoluteValue">The absolute value to format.</param>
     ''' <param name="IsNegative">Indicates whether the original value was negative.</param>
     Private Shared Function FormatByteCount(AbsoluteValue As ULong, IsNegative As Boolean, Convention As ScaleNamingConvention) As String
-      ' FirstCondition is the factor between two neighbouring units.
-      Dim FirstCondition As ULong
+      ' UnitFactor is the factor between two neighbouring units.
+      Dim UnitFactor As ULong
       Dim ProcessingScale As String()
 
       Select Case Convention
         Case ScaleNamingConvention.Decimal
           ProcessingScale = DecimalNames
-          FirstCondition = 1000UL
+          UnitFactor = 1000UL
         Case ScaleNamingConvention.Binary
           ProcessingScale = BinaryNames
-          FirstCondition = 1024UL
+          UnitFactor = 1024UL
         ' Only the two defined enum values are accepted. Any other integer cast to the enum
         ' throws.
         Case Else
@@ -193,8 +193,8 @@ Namespace Wpf.Converters
       ' Each step uses integer division and truncates. In binary mode 1536 becomes 1536\1024 = 1,
       ' giving "1 KiB", while 1023 stays "1023 Bytes".
       For Each CurrentName As String In ProcessingScale
-        If AbsoluteValue >= FirstCondition Then
-          AbsoluteValue \= FirstCondition
+        If AbsoluteValue >= UnitFactor Then
+          AbsoluteValue \= UnitFactor
           Continue For
         End If
         Return (If(IsNegative, "-", "") & AbsoluteValue.ToString() & " " & CurrentName)
