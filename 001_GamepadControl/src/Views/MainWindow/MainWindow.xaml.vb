@@ -35,10 +35,10 @@ Partial Public Class MainWindow
         End Get
     End Property
     Private Sub Gamepads_ItemAdded(sender As Object, e As ItemEventArgs(Of Gamepad)) Handles _Gamepads.ItemAdded
-        AddHandler e.Item.PropertyChanged, AddressOf Gamepsads_Item_PropertyChanged
+        AddHandler e.Item.PropertyChanged, AddressOf Gamepads_Item_PropertyChanged
     End Sub
     Private Sub Gamepads_ItemRemoved(sender As Object, e As ItemEventArgs(Of Gamepad)) Handles _Gamepads.ItemRemoved
-        RemoveHandler e.Item.PropertyChanged, AddressOf Gamepsads_Item_PropertyChanged
+        RemoveHandler e.Item.PropertyChanged, AddressOf Gamepads_Item_PropertyChanged
     End Sub
     ''' <summary>
     ''' Adding or removing a gamepad can change whether any gamepad still qualifies for polling.
@@ -47,7 +47,7 @@ Partial Public Class MainWindow
         UpdateTimerEnabledStates()
     End Sub
 
-    Private Sub Gamepsads_Item_PropertyChanged(ByVal sender As Object, ByVal e As System.ComponentModel.PropertyChangedEventArgs)
+    Private Sub Gamepads_Item_PropertyChanged(ByVal sender As Object, ByVal e As System.ComponentModel.PropertyChangedEventArgs)
         Select Case e.PropertyName
             ' These are the two properties the timer condition reads; other changes do not affect
             ' it.
@@ -378,12 +378,12 @@ Partial Public Class MainWindow
         Next
 
         For Each Configuration As Tuple(Of KeyBindingConfiguration, XElement) In ToBeLoaded_Configurations
-            For Each Action_Definitio In Configuration.Item2.<Actions>.Elements()
+            For Each Action_Definition In Configuration.Item2.<Actions>.Elements()
                 Dim New_Action As New KeyBinding.Configurations.BoundAction
-                New_Action.Input = Action_Definitio.GetAttributeEnum(Of GamepadInput)("Input")
+                New_Action.Input = Action_Definition.GetAttributeEnum(Of GamepadInput)("Input")
                 ' Single requires exactly one child element per BoundAction; none or several
                 ' throws.
-                New_Action.Action = Context.DeserializeAction(Action_Definitio.Elements().Single)
+                New_Action.Action = Context.DeserializeAction(Action_Definition.Elements().Single)
                 Configuration.Item1.Actions.Add(New_Action)
             Next
         Next
