@@ -152,15 +152,14 @@ Namespace Views.MultiActionSelectorWindow
         End Sub
 
         ''' <summary>
-        ''' Builds a new dictionary on every call. Each ViewModels list must cast to IList(Of
-        ''' MultiActionSubActionViewModel), or CType throws InvalidCastException.
+        ''' Builds a new dictionary on every call.
         ''' </summary>
         Public Function ActionsByDirection() As Dictionary(Of KeyBinding.Actions.Direction, IList(Of MultiActionSubActionViewModel))
             Dim Result As New Dictionary(Of KeyBinding.Actions.Direction, IList(Of MultiActionSubActionViewModel))
-            Result.Add(KeyBinding.Actions.Direction.Up, CType(Me.UpActions.ViewModels, IList(Of MultiActionSubActionViewModel)))
-            Result.Add(KeyBinding.Actions.Direction.Down, CType(Me.DownActions.ViewModels, IList(Of MultiActionSubActionViewModel)))
-            Result.Add(KeyBinding.Actions.Direction.Left, CType(Me.LeftActions.ViewModels, IList(Of MultiActionSubActionViewModel)))
-            Result.Add(KeyBinding.Actions.Direction.Right, CType(Me.RightActions.ViewModels, IList(Of MultiActionSubActionViewModel)))
+            Result.Add(KeyBinding.Actions.Direction.Up, Me.UpActions.ViewModels)
+            Result.Add(KeyBinding.Actions.Direction.Down, Me.DownActions.ViewModels)
+            Result.Add(KeyBinding.Actions.Direction.Left, Me.LeftActions.ViewModels)
+            Result.Add(KeyBinding.Actions.Direction.Right, Me.RightActions.ViewModels)
             Return Result
         End Function
 #End Region

@@ -70,9 +70,9 @@ Namespace Views.KeyBindingConfigurationDialog.ViewModels.Button
                 Dim OldValue As KeyBindingConfigurationDialogSubViewModel = _SubViewModel
                 ' Detach from the old sub viewmodel before attaching to the new one. Otherwise
                 ' IsValid changes from a replaced sub viewmodel would still reach this one.
-                If Not Me._SubViewModel Is Nothing Then RemoveHandler DirectCast(Me._SubViewModel, DrateVo.Wpf.NotifyPropertyChanged).ExtendedPropertyChanged, AddressOf SubViewModel_ExtendedPropertyChanged
+                If Not Me._SubViewModel Is Nothing Then RemoveHandler Me._SubViewModel.ExtendedPropertyChanged, AddressOf SubViewModel_ExtendedPropertyChanged
                 Me._SubViewModel = value
-                If Not Me._SubViewModel Is Nothing Then AddHandler DirectCast(Me._SubViewModel, DrateVo.Wpf.NotifyPropertyChanged).ExtendedPropertyChanged, AddressOf SubViewModel_ExtendedPropertyChanged
+                If Not Me._SubViewModel Is Nothing Then AddHandler Me._SubViewModel.ExtendedPropertyChanged, AddressOf SubViewModel_ExtendedPropertyChanged
                 ' OnPropertyChanged event
                 Me.OnExtendedPropertyChanged("SubViewModel", OldValue, value)
             End Set
