@@ -13,12 +13,10 @@ Namespace Views.MultiActionSelectorWindow
                 Dim SourceData = CType(value, System.Collections.ObjectModel.ObservableCollection(Of MultiActionSubActionViewModel))
                 ' Every Convert call builds a new ObservableReverseCollection over the source, so
                 ' rebinding yields a new wrapper each time.
-                Dim NewData = New ObservableReverseCollection(Of MultiActionSubActionViewModel, System.Collections.ObjectModel.ObservableCollection(Of MultiActionSubActionViewModel))(SourceData)
-                Return NewData
+                Return New ObservableReverseCollection(Of MultiActionSubActionViewModel, System.Collections.ObjectModel.ObservableCollection(Of MultiActionSubActionViewModel))(SourceData)
             ElseIf TypeOf value Is System.Collections.ObjectModel.ReadOnlyObservableCollection(Of MultiActionSubActionViewModel) Then
                 Dim SourceData = CType(value, System.Collections.ObjectModel.ReadOnlyObservableCollection(Of MultiActionSubActionViewModel))
-                Dim NewData = New ObservableReverseCollection(Of MultiActionSubActionViewModel, System.Collections.ObjectModel.ReadOnlyObservableCollection(Of MultiActionSubActionViewModel))(SourceData)
-                Return NewData
+                Return New ObservableReverseCollection(Of MultiActionSubActionViewModel, System.Collections.ObjectModel.ReadOnlyObservableCollection(Of MultiActionSubActionViewModel))(SourceData)
             Else
                 Return System.Windows.Data.Binding.DoNothing
             End If
