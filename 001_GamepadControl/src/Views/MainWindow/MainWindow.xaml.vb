@@ -2,7 +2,6 @@ Imports GamepadControl.GamepadData
 Imports System.ComponentModel
 Imports GamepadControl.KeyBinding.Configurations
 Imports GamepadControl.KeyBinding.Actions.Button
-Imports windowsSystem = System
 Imports System.Windows
 Imports System.Windows.Threading
 Imports GamepadControl.KeyBinding.Actions
@@ -245,12 +244,12 @@ Partial Public Class MainWindow
 
 #Region "GamepadSync und Timing"
     ' FPS beim Pollen
-    Private WithEvents GamepadPollTimer As New DispatcherTimer With {.Interval = windowsSystem.TimeSpan.FromMilliseconds(20), .IsEnabled = False}
+    Private WithEvents GamepadPollTimer As New DispatcherTimer With {.Interval = TimeSpan.FromMilliseconds(20), .IsEnabled = False}
     ''' <summary>
     ''' Continuous actions run up to 200 times per second and scale their effect by DeltaTime, so
     ''' the result does not depend on the actual tick rate.
     ''' </summary>
-    Private WithEvents ContinuousActionTimer As New DispatcherTimer With {.Interval = windowsSystem.TimeSpan.FromMilliseconds(5), .IsEnabled = False}
+    Private WithEvents ContinuousActionTimer As New DispatcherTimer With {.Interval = TimeSpan.FromMilliseconds(5), .IsEnabled = False}
 
     Private Sub UpdateTimerEnabledStates()
         ' Beide Timer sind aktiv, wenn mindestens ein Gamepad aktiv und eine Konfiguration zugewiesen ist.
@@ -305,7 +304,7 @@ Partial Public Class MainWindow
     Public ReadOnly Property SettingsDirectoryPath As String
         Get
             ' The path is computed once and reused on later calls.
-            Static Result As String = IO.Path.Combine(windowsSystem.Environment.GetFolderPath(windowsSystem.Environment.SpecialFolder.LocalApplicationData), "GamepadControl")
+            Static Result As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "GamepadControl")
             Return Result
         End Get
     End Property
