@@ -102,8 +102,7 @@ Namespace Views.KeyBindingConfigurationDialog
 			NewEditedConfiguration As KeyBindingConfiguration)
 			Me.ExistingConfigurations = NewExistingConfigurations
 			Me.EditedConfiguration = New KeyBindingConfigurationViewModel(NewEditedConfiguration)
-			' Actions must be an ObservableCollection; any other list type makes DirectCast throw.
-			Me.Actions = New ViewModelCollection(Of BoundAction, BoundActionViewModel)(New ObservableCollectionSource(Of BoundAction)(DirectCast(Me.EditedConfiguration.Target.Actions, ObservableCollection(Of BoundAction))))
+			Me.Actions = New ViewModelCollection(Of BoundAction, BoundActionViewModel)(New ObservableCollectionSource(Of BoundAction)(Me.EditedConfiguration.Target.Actions))
 			Me.Actions.SynchronizeWithList(Me.EditedConfiguration.Target.Actions)
 		End Sub
 
