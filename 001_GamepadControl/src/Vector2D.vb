@@ -76,7 +76,7 @@ Public Structure Vector2D
     Public Shared Function FromPolar(ByVal Length As Double, ByVal Angle As Double) As Vector2D
         ' Inverse of Length and Angle, and a negative length points the opposite way. FromPolar(2,
         ' π/2) gives about (0, 2), where X is a tiny rounding residue rather than exactly 0.
-        Return New Vector2D(CDbl(Math.Cos(Angle) * Length),
-                            CDbl(Math.Sin(Angle) * Length))
+        Return New Vector2D(Math.Cos(Angle) * Length,
+                            Math.Sin(Angle) * Length)
     End Function
 End Structure
