@@ -118,8 +118,7 @@ Namespace XInput.Native
             If (Magnitude < Deadzone) Then
                 Return 0
             Else
-                Dim SignedPercent = Math.Sign(RawValue) * (Magnitude - Deadzone) / (Maximum - Deadzone)
-                Return SignedPercent
+                Return Math.Sign(RawValue) * (Magnitude - Deadzone) / (Maximum - Deadzone)
             End If
         End Function
 
@@ -134,9 +133,7 @@ Namespace XInput.Native
                     Throw New NopeException
             End Select
 
-            Dim AdjustedValue = ApplyDeadzone(RawValue, Byte.MaxValue, NativeGamepadState.TriggerDeadzone)
-
-            Return AdjustedValue
+            Return ApplyDeadzone(RawValue, Byte.MaxValue, NativeGamepadState.TriggerDeadzone)
         End Function
 
         ''' <summary>

@@ -39,8 +39,7 @@ Public Structure XnaGamepadStateAdapter
     ''' PlayerIndex is ignored. Every index gets the same default structure.
     ''' </summary>
     Public Shared Function GetState(ByVal PlayerIndex As XInput.PlayerIndex) As XnaGamepadStateAdapter
-        Dim StaticState As New XnaGamepadStateAdapter
-        Return StaticState
+        Return New XnaGamepadStateAdapter
     End Function
 
     Public Shared Sub DoLoadTest()

@@ -97,11 +97,9 @@ Namespace KeyBinding.Actions.Button
 
 #Region "Serialization"
         Public Overrides Function Serialize(ByVal Context As KeyBinding.Serialization.SerializationContext) As System.Xml.Linq.XElement
-            Dim Root As XElement
             ' The Boolean is embedded as an XML attribute value, so it is written in lowercase as
             ' "true" or "false".
-            Root = <RunProgramAction FilePath=<%= Me.FilePath %> Arguments=<%= Me.Arguments %> IgnoreNonExistingFilePath=<%= Me.IgnoreNonExistingFilePath %>/>
-            Return Root
+            Return <RunProgramAction FilePath=<%= Me.FilePath %> Arguments=<%= Me.Arguments %> IgnoreNonExistingFilePath=<%= Me.IgnoreNonExistingFilePath %>/>
         End Function
 #End Region
     End Class

@@ -35,8 +35,7 @@ Public Class DebugTriggerAction
         Dim XmlNamespace As XNamespace = ""
         Dim XName_DebugTriggerAction As XName = XmlNamespace.GetName("DebugTriggerAction")
 
-        Dim Result As New XElement(XName_DebugTriggerAction)
-        Return Result
+        Return New XElement(XName_DebugTriggerAction)
     End Function
 
 
