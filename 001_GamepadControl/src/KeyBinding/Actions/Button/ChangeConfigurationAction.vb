@@ -72,8 +72,8 @@ Public Class ChangeConfigurationAction
 
         ' A missing attribute leaves the target Nothing. Otherwise the identifier is resolved
         ' through Context, which must already know that configuration.
-        Dim targetconfiguration_guid = Source.TryGetAttributeGuid("TargetConfiguration", False)
-        If targetconfiguration_guid.HasValue Then TargetConfiguration = Context.GetConfigurationByIdentifier(targetconfiguration_guid.Value)
+        Dim TargetConfigurationGuid = Source.TryGetAttributeGuid("TargetConfiguration", False)
+        If TargetConfigurationGuid.HasValue Then TargetConfiguration = Context.GetConfigurationByIdentifier(TargetConfigurationGuid.Value)
 
     End Sub
     Public Overrides Function Serialize(Context As SerializationContext) As XElement

@@ -37,20 +37,20 @@ Public Class MouseMoveByIntervalAction
 
         ' Sets the absolute screen position directly rather than sending a relative move through
         ' SendInput.
-        Dim _point = System.Windows.Forms.Cursor.Position
-        Dim _pointx = _point.X
-        Dim _pointy = _point.Y
+        Dim Position = System.Windows.Forms.Cursor.Position
+        Dim PositionX = Position.X
+        Dim PositionY = Position.Y
         ' Example: at (100, 200), Up with Steps 5 gives (100, 195). A negative Steps value
         ' reverses the direction. A Direction outside these four cases leaves the point unchanged.
         Select Case Me.Direction
-            Case Direction.Up : _pointy -= Steps
-            Case Direction.Down : _pointy += Steps
-            Case Direction.Left : _pointx -= Steps
-            Case Direction.Right : _pointx += Steps
+            Case Direction.Up : PositionY -= Steps
+            Case Direction.Down : PositionY += Steps
+            Case Direction.Left : PositionX -= Steps
+            Case Direction.Right : PositionX += Steps
         End Select
 
-        Dim _newpoint As New System.Drawing.Point(_pointx, _pointy)
-        System.Windows.Forms.Cursor.Position = _newpoint
+        Dim NewPosition As New System.Drawing.Point(PositionX, PositionY)
+        System.Windows.Forms.Cursor.Position = NewPosition
     End Sub
 
     Public Overrides Function Clone() As KeyBindingAction

@@ -14,13 +14,13 @@ Public Class MouseMoveAction
 
     <MultithreadingAwareness()>
     Protected Overrides Sub ApplyActionCore(MovementX As Integer, MovementY As Integer)
-        Dim inputDown As New Native.SendInput.Input()
-        inputDown.Type = Native.SendInput.Type.Mouse
-        inputDown.Data.MouseInput.dx = MovementX
-        inputDown.Data.MouseInput.dy = MovementY
-        inputDown.Data.MouseInput.dwFlags = MouseEventFlags.MOVE
+        Dim MoveInput As New Native.SendInput.Input()
+        MoveInput.Type = Native.SendInput.Type.Mouse
+        MoveInput.Data.MouseInput.dx = MovementX
+        MoveInput.Data.MouseInput.dy = MovementY
+        MoveInput.Data.MouseInput.dwFlags = MouseEventFlags.MOVE
         ' A zero step still sends a move input of 0,0.
-        Native.SendInput.NativeMethods.DispatchSendInput(inputDown)
+        Native.SendInput.NativeMethods.DispatchSendInput(MoveInput)
     End Sub
     ''' <summary>
     ''' A fresh instance only; the base Clone copies the shared settings onto it.

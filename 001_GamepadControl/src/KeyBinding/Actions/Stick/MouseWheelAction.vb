@@ -16,12 +16,12 @@ Public Class MouseWheelAction
         If MovementY <> 0 Then SendInput(MovementY, MouseEventFlags.WHEEL)
     End Sub
     Private Sub SendInput(Data As Integer, Flags As Native.SendInput.MouseEventFlags)
-        Dim inputDown As New Native.SendInput.Input()
-        inputDown.Type = Native.SendInput.Type.Mouse
+        Dim WheelInput As New Native.SendInput.Input()
+        WheelInput.Type = Native.SendInput.Type.Mouse
         ' Win32 counts 120 as one wheel notch, so a delta of 1 scrolls 1/120 of a notch.
-        inputDown.Data.MouseInput.mouseData = Data
-        inputDown.Data.MouseInput.dwFlags = Flags
-        Native.SendInput.NativeMethods.DispatchSendInput(inputDown)
+        WheelInput.Data.MouseInput.mouseData = Data
+        WheelInput.Data.MouseInput.dwFlags = Flags
+        Native.SendInput.NativeMethods.DispatchSendInput(WheelInput)
     End Sub
     ''' <summary>
     ''' A fresh instance only; the base Clone copies the settings.
