@@ -108,12 +108,12 @@ Namespace KeyBinding.Actions.Button
         ''' shared with the source.
         ''' </summary>
         Public Overrides Function Clone() As KeyBindingAction
-            Dim f As New MultiAction
-            f.UpActions.AddRange(Me.UpActions.Select(Function(i) i.Clone))
-            f.DownActions.AddRange(Me.DownActions.Select(Function(i) i.Clone))
-            f.LeftActions.AddRange(Me.LeftActions.Select(Function(i) i.Clone))
-            f.RightActions.AddRange(Me.RightActions.Select(Function(i) i.Clone))
-            Return f
+            Dim Result As New MultiAction
+            Result.UpActions.AddRange(Me.UpActions.Select(Function(i) i.Clone))
+            Result.DownActions.AddRange(Me.DownActions.Select(Function(i) i.Clone))
+            Result.LeftActions.AddRange(Me.LeftActions.Select(Function(i) i.Clone))
+            Result.RightActions.AddRange(Me.RightActions.Select(Function(i) i.Clone))
+            Return Result
         End Function
 #End Region
 
@@ -227,12 +227,12 @@ Namespace KeyBinding.Actions.Button
             Me.OnPublicAction(e)
         End Sub
         Public Function Clone() As MultiActionSubAction
-            Dim f As New MultiActionSubAction
-            f.Name = Me.Name
+            Dim Result As New MultiActionSubAction
+            Result.Name = Me.Name
             ' Requires Action to be set. Nothing here throws a NullReferenceException. Assigning
             ' through the property hooks the copy up to its own cloned action.
-            f.Action = DirectCast(Me.Action.Clone, ButtonKeyBindingActionBase)
-            Return f
+            Result.Action = DirectCast(Me.Action.Clone, ButtonKeyBindingActionBase)
+            Return Result
         End Function
     End Class
 End Namespace

@@ -74,11 +74,11 @@ Namespace KeyBinding.Actions.Button
         ''' Erstellt einen tiefen Klon dieser Instanz.
         ''' </summary>
         Public Overrides Function Clone() As KeyBindingAction
-            Dim f As New RunProgramAction
-            f.FilePath = Me.FilePath
-            f.Arguments = Me.Arguments
-            f.IgnoreNonExistingFilePath = Me.IgnoreNonExistingFilePath
-            Return f
+            Dim Result As New RunProgramAction
+            Result.FilePath = Me.FilePath
+            Result.Arguments = Me.Arguments
+            Result.IgnoreNonExistingFilePath = Me.IgnoreNonExistingFilePath
+            Return Result
         End Function
 #End Region
 
